@@ -1,0 +1,67 @@
+Namespace SignatureServer
+Public Class FormPassword
+    Private formHelper As PathHelper2.FormState = New PathHelper2.FormState()
+
+    Public Sub New()
+        InitializeComponent()
+        formHelper.sw()
+        textBoxPassword.Focus()
+
+        AddHandler Me.Activated, AddressOf BrieffensterInVordergrund
+
+    End Sub
+
+    Private Sub BrieffensterInVordergrund(ByVal sender As Object, ByVal e As EventArgs)
+        Me.BringToFront()
+        Me.Focus()
+        Me.textBoxPassword.Focus()
+    End Sub
+
+    Public WriteOnly Property Caption() As String
+        Set(ByVal value As String)
+            Me.label1.Text = value
+        End Set
+    End Property
+
+    Private Function PasswordIsValid(ByVal ergebnis As String) As Boolean
+        Dim jetzt As DateTime = DateTime.Now
+        Dim wochentag As String = jetzt.ToString("dddd")
+        Dim r1 As Char() = wochentag.Reverse.ToArray
+        Dim wochentagKurz As String = DateTime.Now.ToString("ddd")
+        Dim r2 As Char() = wochentagKurz.Reverse.ToArray
+        Dim wochentagSonder As String = DateTime.Now.ToString("dldy")
+        Dim r3 As Char() = wochentagSonder.Reverse.ToArray
+        If (ergebnis = New String(r1)) OrElse (ergebnis = New String(r2)) OrElse (ergebnis = New String(r3)) Then
+            Return True
+        End If
+        Return False
+    End Function
+
+    Private Sub buttonOK_Click(ByVal sender As Object, ByVal e As EventArgs)
+        If PasswordIsValid(textBoxPassword.Text) = True Then
+            Me.DialogResult = DialogResult.OK
+        End If
+    End Sub
+
+    Private Sub buttonCancel_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Me.DialogResult = DialogResult.Cancel
+    End Sub
+
+    Private Sub textBoxPassword_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+        If e.KeyChar = vbCr Then
+            e.Handled = True
+            buttonOK_Click(sender, Nothing)
+        End If
+    End Sub
+
+    Private Sub btn_RefreshPic_Click(sender As Object, e As EventArgs)
+        formHelper.sw()
+        textBoxPassword.Focus()
+    End Sub
+
+    Private Sub FormPassword_FormClosed(sender As Object, e As FormClosedEventArgs)
+        formHelper.sx()
+    End Sub
+
+End Class
+End Namespace
