@@ -83,7 +83,7 @@ Friend Class CertificateGenerator
 		keyGen.Init(keyParams)
 		Dim keypair As AsymmetricCipherKeyPair = keyGen.GenerateKeyPair()
 		Dim certGen As X509V3CertificateGenerator = New X509V3CertificateGenerator()
-		Dim CN As X509Name = New X509Name(RSA_CERT_MASTER_NAME)
+		Dim CN As X509Name = New X509Name("CN=" + RSA_CERT_MASTER_NAME)
 		certGen.SetSerialNumber(serialNumber)
 		certGen.SetIssuerDN(cacert.IssuerDN)
 		certGen.SetNotBefore(notBefore)

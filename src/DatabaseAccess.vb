@@ -245,7 +245,7 @@ Friend Class DatabaseAccess
                         Dim settings As New Ini.IniFile(iniFileName)
                         Dim folder As String = settings.ReadString("Settings", "OutputPath", "")
                         If Directory.Exists(folder) Then
-                                folder = EnsureTrailingSeparator(folder) & "Output"
+                                folder = EnsureTrailingSeparator(folder) & "Output\"
                                 ' CreateDirectory returns the folder when it already exists and
                                 ' throws on failure. There is no Try here, so such errors reach
                                 ' the caller.

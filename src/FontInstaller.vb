@@ -83,7 +83,7 @@ Friend Class FontInstaller
 	''' <returns>True - подготовка выполнена</returns>
 	Public Function EnsureFontInstalled() As Boolean
 		' The installer is expected in a fonts subfolder next to the executable.
-		Dim pathChrackInstall As String = PathHelper2.EnsureTrailingSeparator(System.IO.Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath)) & "fonts\CharackInstall.exe"
+		Dim pathChrackInstall As String = PathHelper.AddTrailingSeparator(System.IO.Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath)) & "fonts\CharackInstall.exe"
 		If System.IO.File.Exists(pathChrackInstall) Then
 			System.Windows.Forms.MessageBox.Show("Для подготовки системы к работе запустите CharackInstall.exe от имени Администратора, дождитесь выполнения и перезапустить систему")
 			Dim start As New System.Diagnostics.ProcessStartInfo

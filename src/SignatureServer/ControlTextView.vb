@@ -720,7 +720,7 @@ Public Class ControlTextView
               tblCell.CellFormat.VerticalAlignment = TXTextControl.VerticalAlignment.Top
               ' Same cell-width fit as on drop: a 300-pixel cell and a 600-pixel image give 50
               ' percent horizontally and vertically.
-              Dim ScaleRatio As Single = ImageLayout.TwipsToPixels(textControl1, tblCell.Width) / img.Width
+              Dim ScaleRatio As Single = GraphicsHelper.TwipsToPixelsX(textControl1, tblCell.Width) / img.Width
               'reduce image size
               txImage.HorizontalScaling = CInt(Fix(ScaleRatio * 100))
               txImage.VerticalScaling = CInt(Fix(ScaleRatio * 100))
@@ -1840,7 +1840,7 @@ Public Class ControlTextView
             If tblCell IsNot Nothing Then
               'Set alignment
               tblCell.CellFormat.VerticalAlignment = TXTextControl.VerticalAlignment.Top
-              Dim ScaleRatio As Single = ImageLayout.TwipsToPixels(textControl1, tblCell.Width) / img.Width
+              Dim ScaleRatio As Single = GraphicsHelper.TwipsToPixelsX(textControl1, tblCell.Width) / img.Width
               'reduce image size
               txImage.HorizontalScaling = CInt(Fix(ScaleRatio * 100))
               txImage.VerticalScaling = CInt(Fix(ScaleRatio * 100))
@@ -1926,7 +1926,7 @@ Public Class ControlTextView
             ' is divided by the image width. A 300-pixel cell and a 600-pixel image give 50
             ' percent; a 150-pixel image gives 200 percent. Height uses the same ratio, so the
             ' aspect ratio is kept.
-            Dim ScaleRatio As Single = ImageLayout.TwipsToPixels(textControl1, tblCell.Width) / img.Width
+            Dim ScaleRatio As Single = GraphicsHelper.TwipsToPixelsX(textControl1, tblCell.Width) / img.Width
             'reduce image size
 
             moveLeftImage.HorizontalScaling = CInt(Fix(ScaleRatio * 100))

@@ -47,7 +47,7 @@ Public Class FormDocument
         controlTextView.OnSignature = New ControlTextView.DelegateOnSignature(AddressOf FreHand)
 
         ' Pfad PFX-Zertifikat festlegen
-        path_pfx = PathHelper2.Path(Path.GetDirectoryName(Application.ExecutablePath)) + My.Resources.Resource.zertifikat_pfx
+        path_pfx = PathHelper.AddTrailingSeparator(Path.GetDirectoryName(Application.ExecutablePath)) + My.Resources.Resource.zertifikat_pfx
     End Sub
 
     ''' <summary>
@@ -192,8 +192,7 @@ Public Class FormDocument
             pdfInfo.Creator = My.Resources.Resource.system_info_sender
 
             'Sign XML document
-            Dim cert As New X509Certificate2()
-            cert.Import(Me.path_pfx, AppConstants.PrimaryValue, X509KeyStorageFlags.DefaultKeySet)
+            Dim cert As New X509Certificate2(Me.path_pfx, AppConstants.PrimaryValue, X509KeyStorageFlags.DefaultKeySet)
 
             ' Every collected signature adds exactly one hidden stamp annotation to this fresh
             ' document, so a retry never stamps twice. Any failure returns from the whole method
@@ -709,7 +708,7 @@ Public Class FormDocument
 
                     Dim ls As Dictionary(Of String, Byte()) = FormDocument.Decompress(New MemoryStream(bytesDoc))
 
-                    Dim doc = New Xml.XmlDocument() With {.PreserveWhitespace = True}
+                    Dim doc = New System.Xml.XmlDocument() With {.PreserveWhitespace = True}
                     doc.LoadXml(Me.GetTextFromByte(ls("word/document.xml")))
                     Dim node As XmlNode = Me.GetXMLNodeByAttributeValue(doc.DocumentElement, "w:drawing", "drawingIDChars", imageName)
                     Dim dn As String = Me.GetXpath(node)
@@ -719,7 +718,7 @@ Public Class FormDocument
                     Dim nodeTag As XmlNode = Me.GetXMLNodeWithAttribute(node.ParentNode, "a:blip", "r:embed")
                     Dim imgRessource As String = nodeTag.Attributes("r:embed").Value
 
-                    Dim docRessource = New Xml.XmlDocument() With {.PreserveWhitespace = True}
+                    Dim docRessource = New System.Xml.XmlDocument() With {.PreserveWhitespace = True}
                     docRessource.LoadXml(Me.GetTextFromByte(ls("word/_rels/document.xml.rels")))
 
                     Dim nodeRes As XmlNode = Me.GetXMLNodeByAttributeValue(docRessource.DocumentElement, "Relationship", "Id", imgRessource)

@@ -21,10 +21,12 @@ Public Class FormDocumentPDF
     Private licFileName As String
 
     Private domManip As DomManipulationDotnetInterop
-    <DllImport("user32.dll", CharSet:=CharSet.Auto)>
+    ' Hands the message to that window's WndProc at once, as user32's SendMessage does.
     Private Shared Function SendMessage(ByVal p0 As IntPtr, ByVal p1 As UInteger, ByVal p2 As Integer,
                                         ByVal p3 As Integer) As Boolean
-
+        Dim m = Message.Create(p0, CInt(p1), New IntPtr(p2), New IntPtr(p3))
+        DirectCast(Control.FromHandle(p0), FormDocumentPDF).WndProc(m)
+        Return m.Result <> IntPtr.Zero
     End Function
     <DllImport("user32.dll", CharSet:=CharSet.Auto)>
     Private Shared Function PostMessage(ByVal p0 As IntPtr, ByVal p1 As UInteger, ByVal p2 As Integer,
@@ -71,7 +73,7 @@ Public Class FormDocumentPDF
         NavigateStartSite = New System.Uri(RootFolder + "\web\viewer.html").AbsoluteUri
 
 
-        licFileName = PathHelper2.GetFolderLocation(System.IO.Path.GetDirectoryName(Application.ExecutablePath)) + "KeyStore\ValvaLor.pfx"
+        licFileName = PathHelper.AddTrailingSeparator(System.IO.Path.GetDirectoryName(Application.ExecutablePath)) + "KeyStore\ValvaLor.pfx"
         ' Set here so it is already in the process environment when OpenViewer creates the
         ' WebView2 environment.
         Environment.SetEnvironmentVariable("WEBVIEW2_PDF_TOOLBAR_ITEMS", "Save,Print,SaveAs,ZoomIn,ZoomOut,Rotate,FitPage,PageLayout,Bookmarks,PageSelector,Search,FullScreen,MoreSettings")
@@ -196,8 +198,6 @@ Public Class FormDocumentPDF
             AddHandler hb.CoreWebView2.IsDefaultDownloadDialogOpenChanged, AddressOf OpenDefaultDownloadDialog
 
             AddHandler hb.CoreWebView2.ScriptDialogOpening, AddressOf hbCoreWebView2ScriptDialogOpening
-
-            AddHandler hb.WebMessageReceived, AddressOf OnWebMessageReceived
 
             domManip = New DomManipulationDotnetInterop()
 
@@ -709,8 +709,7 @@ Public Class FormDocumentPDF
             pdfDoc.DocInfo.Subject = "Durchgeführte Signaturen und Zeitstempel"
             pdfDoc.DocInfo.Creator = "Velnotor Signaturserver"
 
-            Dim cert = New System.Security.Cryptography.X509Certificates.X509Certificate2
-            cert.Import(licFileName, AppConstants.PrimaryValue, System.Security.Cryptography.X509Certificates.X509KeyStorageFlags.DefaultKeySet)
+            Dim cert = New System.Security.Cryptography.X509Certificates.X509Certificate2(licFileName, AppConstants.PrimaryValue, System.Security.Cryptography.X509Certificates.X509KeyStorageFlags.DefaultKeySet)
 
             ' Each signature's XML is encrypted into a hidden, non-viewable stamp annotation. Any
             ' failure returns with nothing sent and the form left open.

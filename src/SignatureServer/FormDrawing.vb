@@ -119,6 +119,8 @@ Public Class FormDrawing
         End If
 
         drawGraphics.Dispose()
+        ' A tap without moving leaves an empty path, which GraphicsPath cannot be built from.
+        If currentPath.PointCount = 0 Then Exit Sub
 
         Dim penWidth As Integer = 2
         Integer.TryParse(cb_Brush.Text, penWidth)
@@ -229,6 +231,8 @@ Public Class FormDrawing
 
         ' The form keeps 100 pixels below the picture box, and the box width follows the image
         ' aspect ratio. For example, an image 1000 by 500 in a box 338 high gives width 676.
+        ' Auto-scaling in InitializeComponent resizes the box before it has a background image.
+        If pictureBox1.BackgroundImage Is Nothing Then Exit Sub
         Dim formHeight As Integer = pictureBox1.Top + pictureBox1.Height + 100
         Me.Height = formHeight
 

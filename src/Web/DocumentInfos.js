@@ -1,0 +1,2 @@
+// Posts FireSignature with the current PDF (Base64) back to FormDocumentPDF.
+signer.documentInfos();

@@ -1,0 +1,255 @@
+' Tests of the small dialogs (issue 10, items 8-10), each shown modally and answered through Ui:
+' one test per dialog's job, then its rules. Keys and mouse reach a control through its own
+' On... method, as a real key press or mouse drag would.
+Imports System.Globalization
+Imports System.Reflection
+Imports System.Threading
+Imports SignatureServer
+
+Public Class DialogTests
+
+    Private Shared Sub Raise(c As Control, method As String, e As EventArgs)
+        GetType(Control).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {e})
+    End Sub
+
+    Private Shared Sub PressEnter(c As Control)
+        Raise(c, "OnKeyPress", New KeyPressEventArgs(ChrW(13)))
+    End Sub
+
+    Private Shared Sub Click(f As Control, name As String)
+        Ui.Find(Of Button)(f, name).PerformClick()
+    End Sub
+
+    Private Shared Sub PenWidth(f As Form, w As String)
+        ' the width list's own entries are hidden strings here, so a number is added
+        Dim list = Ui.All(f).OfType(Of ComboBox).Single()
+        list.SelectedIndex = list.Items.Add(w)
+    End Sub
+
+    ''' <summary>Drags the mouse on the box from x = 10 to the middle at height y.</summary>
+    Private Shared Sub Drag(pb As PictureBox, y As Integer)
+        Raise(pb, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 10, y, 0))
+        Raise(pb, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, pb.Width \ 2, y, 0))
+        Raise(pb, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, pb.Width \ 2, y, 0))
+    End Sub
+
+    Private Shared Function Show(f As Form, ParamArray answers As Action(Of Form)()) As DialogResult
+        Dim r = DialogResult.None
+        Ui.Answer(Sub() r = f.ShowDialog(), answers)
+        Return r
+    End Function
+
+    <Fact>
+    Public Sub FormPassword_OkForTodaysWeekdayReversed()
+        Dim culture = Thread.CurrentThread.CurrentCulture
+        Try
+            Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
+            Dim word = StrReverse({"Sonntag", "Montag", "Dienstag", "Mittwoch", "Donnerstag", "Freitag", "Samstag"}(DateTime.Now.DayOfWeek))
+            Using f As New FormPassword()
+                Assert.Equal(DialogResult.OK, Show(f, Sub(d)
+                                                          Ui.Find(Of TextBox)(d, "textBoxPassword").Text = word
+                                                          Click(d, "buttonOK")
+                                                      End Sub))
+            End Using
+        Finally
+            Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FormPassword_WrongWordStaysOpen_ShortForm_Enter_Abbrechen()
+        Dim stillOpen = False
+        Using f As New FormPassword()
+            Assert.Equal(DialogResult.OK, Show(f, Sub(d)
+                                                      Dim tb = Ui.Find(Of TextBox)(d, "textBoxPassword")
+                                                      tb.Text = DateTime.Now.ToString("dddd")
+                                                      Click(d, "buttonOK")
+                                                      stillOpen = d.DialogResult = DialogResult.None
+                                                      tb.Text = StrReverse(DateTime.Now.ToString("ddd"))
+                                                      PressEnter(tb)
+                                                  End Sub))
+        End Using
+        Assert.True(stillOpen)
+        Using f As New FormPassword()
+            Assert.Equal(DialogResult.Cancel, Show(f, Sub(d) Click(d, "buttonCancel")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FormDrawing_StrokesUndoRedoAndCompleteImage()
+        Dim bg As New Bitmap(1304, 676)
+        Using g = Graphics.FromImage(bg)
+            g.Clear(Color.Yellow)
+        End Using
+        Dim seen As New List(Of Color)
+        Dim at As Func(Of FormDrawing, Integer, Color) = Function(d, y) d.GetCompleteImage().GetPixel(300, CInt(y * bg.Height / d.pictureBox1.Height))
+        Using d As New FormDrawing With {.BackgroundImage = bg}
+            Dim y1 = 0, y2 = 0, y3 = 0
+            Assert.Equal(DialogResult.OK, Show(d, Sub(f)
+                                                      Dim pb = d.pictureBox1
+                                                      y1 = pb.Height \ 5 : y2 = pb.Height \ 2 : y3 = pb.Height * 4 \ 5
+                                                      PenWidth(f, "9")
+                                                      Drag(pb, y1)
+                                                      Ui.All(f).OfType(Of Panel).Single().BackColor = Color.Blue
+                                                      Drag(pb, y2)
+                                                      Click(f, ResourceStrings.LookupString(24480))
+                                                      seen.Add(at(d, y2))
+                                                      Click(f, ResourceStrings.LookupString(24499))
+                                                      seen.Add(at(d, y2))
+                                                      Click(f, ResourceStrings.LookupString(24480))
+                                                      Drag(pb, y3)
+                                                      Click(f, ResourceStrings.LookupString(24499))
+                                                      Click(f, ResourceStrings.LookupString(22251))
+                                                  End Sub))
+            Dim img = d.GetCompleteImage()
+            Assert.Equal(bg.Size, img.Size)
+            seen.AddRange({at(d, y1), at(d, y2), at(d, y3), at(d, y1 - 10)})
+            Assert.Equal({Color.Yellow, Color.Blue, Color.Red, Color.Yellow, Color.Blue, Color.Yellow}.Select(Function(c) c.ToArgb()), seen.Select(Function(c) c.ToArgb()))
+            Assert.Equal(DialogResult.Cancel, Show(d, Sub(f) Click(f, ResourceStrings.LookupString(22208))))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FormDrawing_UndoRedoClampAndNoBackground()
+        Using d As New FormDrawing()
+            Assert.Throws(Of ArgumentException)(Function() d.GetCompleteImage())
+            Dim bg As New Bitmap(200, 100)
+            d.BackgroundImage = bg
+            Dim colors As New List(Of Integer)
+            Show(d, Sub(f)
+                        PenWidth(f, "5")
+                        ' a tap without moving draws nothing
+                        Raise(d.pictureBox1, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 50, 50, 0))
+                        Raise(d.pictureBox1, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 50, 50, 0))
+                        colors.Add(d.GetCompleteImage().GetPixel(16, 16).ToArgb())
+                        Drag(d.pictureBox1, d.pictureBox1.Height \ 2)
+                        For Each id In {24480, 24480, 24499, 24499, 24499, 24480}
+                            Click(f, ResourceStrings.LookupString(id))
+                            colors.Add(d.GetCompleteImage().GetPixel(50, 50).ToArgb())
+                        Next
+                        Click(f, ResourceStrings.LookupString(22208))
+                    End Sub)
+            Dim w = Color.White.ToArgb(), r = Color.Red.ToArgb()
+            Assert.Equal({w, w, w, r, r, r, w}, colors)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FormEingabe_EnterConfirmsText()
+        Using f As New FormEingabe With {.EingabeText = "alt", .Caption = "Bemerkung"}
+            Assert.Equal(DialogResult.OK, Show(f, Sub(d)
+                                                      Dim tb = Ui.All(d).OfType(Of RichTextBox).Single()
+                                                      tb.Text = "neuer Text"
+                                                      PressEnter(tb)
+                                                  End Sub))
+            Assert.Equal("neuer Text", f.EingabeText)
+            Assert.Equal(DialogResult.OK, Show(f, Sub(d) Click(d, ResourceStrings.LookupString(22251))))
+        End Using
+        Using f As New FormEingabe()
+            Assert.Equal(DialogResult.Cancel, Show(f))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FormPlzOrt_PlzOrtAndCheckedOk()
+        Using p As New FormPlzOrt()
+            p.PlzOrt = "1010 Wien"
+            Assert.Equal("1010", Ui.Find(Of TextBox)(p, "txtBoxPlz").Text)
+            Assert.Equal("1010 Wien", p.PlzOrt)
+            Dim r = DialogResult.None
+            Dim shown = Ui.Answer(Sub() r = p.ShowDialog(),
+                                  Sub(d) d.BeginInvoke(Sub()
+                                                           Ui.Find(Of TextBox)(d, "txtBoxPlz").Text = "Wien"
+                                                           Click(d, "buttonOK")
+                                                           Ui.Find(Of TextBox)(d, "txtBoxPlz").Text = " 1020 "
+                                                           Click(d, "buttonOK")
+                                                       End Sub),
+                                  Ui.Press(DialogResult.OK))
+            Assert.Equal({"Wohnort", "Ungültige Postleitzahl: Postleitzahl muss eine 4-5 stellige Nummer sein."}, shown)
+            Assert.Equal(DialogResult.OK, r)
+            Assert.Equal("1020 Wien", p.PlzOrt)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FormPlzOrt_SetterRulesAndAbbrechen()
+        Using p As New FormPlzOrt()
+            p.PlzOrt = "Wien Mitte"
+            Assert.Equal(" Wien Mitte", p.PlzOrt)
+            p.PlzOrt = "Graz"
+            Assert.Equal(" Wien Mitte", p.PlzOrt)
+            p.PlzOrt = "8010 Graz"
+            Ui.Find(Of TextBox)(p, "textBoxOrt").Text = " "
+            Dim r = DialogResult.None
+            Dim shown = Ui.Answer(Sub() r = p.ShowDialog(),
+                                  Sub(d) d.BeginInvoke(Sub()
+                                                           Click(d, "buttonOK")
+                                                           Click(d, "buttonCancel")
+                                                       End Sub),
+                                  Ui.Press(DialogResult.OK))
+            Assert.Equal({"Wohnort", "Ungültige Postleitzahl: Postleitzahl muss eine 4-5 stellige Nummer sein."}, shown)
+            Assert.Equal(DialogResult.Cancel, r)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FormGender_ValueSelectsAndOk()
+        Using g As New FormGender()
+            Dim cb = Ui.Find(Of ComboBox)(g, "comboBoxSelect")
+            Assert.Equal({"<Bitte auswählen>", "Frau", "Herr"}, cb.Items.Cast(Of String))
+            Assert.Equal(0, cb.SelectedIndex)
+            g.Value = "[Anrede=" & ResourceStrings.LookupString(26507) & "]"
+            Assert.Equal("Herr", cb.SelectedItem)
+            g.Value = "[Anrede=Frau]"
+            Assert.Equal("Frau", cb.SelectedItem)
+            g.Value = "Herr"
+            g.Value = "[Herr]"
+            g.Value = ""
+            Assert.Equal("Frau", cb.SelectedItem)
+            g.Value = "[Anrede=Kind]"
+            Assert.Equal(-1, cb.SelectedIndex)
+            Assert.Equal(DialogResult.OK, Show(g, Sub(d)
+                                                      cb.SelectedIndex = 2
+                                                      Click(d, "buttonOK")
+                                                  End Sub))
+            Assert.Equal("Herr", cb.SelectedItem)
+            Assert.Equal(DialogResult.Cancel, Show(g, Sub(d) Click(d, "buttonCancel")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FormListe_SortedItemsAndChoice()
+        Using fl As New FormListe With {.Caption = "Farbe"}
+            fl.listBox1.Items.Add(New FormListe.ListBoxItem("Rot", "1"))
+            fl.listBox1.Items.Add(New FormListe.ListBoxItem("Blau", "2"))
+            fl.listBox1.Items.Add(New FormListe.ListBoxItem("Grün"))
+            Assert.Equal({"Blau", "Grün", "Rot"}, fl.listBox1.Items.Cast(Of Object).Select(Function(i) i.ToString()))
+            Assert.Equal(2, fl.listBox1.Items.IndexOf("Rot"))
+            Assert.True(New FormListe.ListBoxItem("Rot", "1").Equals("Rot"))
+            Assert.False(New FormListe.ListBoxItem("Rot", "1").Equals(New FormListe.ListBoxItem("Rot", "1")))
+            Assert.Equal(DialogResult.OK, Show(fl, Sub(d)
+                                                       fl.listBox1.SelectedIndex = 2
+                                                       Click(d, "ButtonOK")
+                                                   End Sub))
+            Dim li = CType(fl.listBox1.SelectedItem, FormListe.ListBoxItem)
+            Assert.Equal({"Rot", "1"}, {li.Text, li.Index})
+            Assert.Equal("", CType(fl.listBox1.Items(1), FormListe.ListBoxItem).Index)
+            Assert.Equal(DialogResult.Cancel, Show(fl, Sub(d) Click(d, "ButtonCancel")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FormInsertTable_RowsColumnsOkAndAbbrechen()
+        Using t As New FormInsertTable()
+            Assert.Equal({2D, 5D}, {t.TopNumeric.Value, t.BottomNumeric.Value})
+            Assert.Equal(DialogResult.OK, Show(t, Sub(d)
+                                                      t.TopNumeric.Value = 3
+                                                      t.BottomNumeric.Value = 4
+                                                      Ui.Press(DialogResult.OK)(d)
+                                                  End Sub))
+            Assert.Equal({3D, 4D}, {t.TopNumeric.Value, t.BottomNumeric.Value})
+            Assert.Equal(DialogResult.Cancel, Show(t, Ui.Press(DialogResult.Cancel)))
+        End Using
+    End Sub
+
+End Class

@@ -1,0 +1,253 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Reflection
+Imports System.Security.Cryptography
+Imports System.Text
+Imports System.Text.RegularExpressions
+Imports System.Threading
+Imports Ionic.Zip
+Imports MideTro
+Imports PdfSharp.Pdf
+Imports PdfSharp.Pdf.IO
+Imports SignatureServer
+
+' The PDF window: FormDocumentPDF on example/timestamp.pdf with the repo's web files (src/Web),
+' the browser stand-in playing the viewer page, and a TcpListener on loopback as the sign server.
+Public Class PdfWindowTests
+    Private Shared ReadOnly Bin As String = AppDomain.CurrentDomain.BaseDirectory
+    Private Shared ReadOnly Repo As String = Path.GetFullPath(Path.Combine(Bin, "..", "..", "..", ".."))
+    Private Const Question = "Achtung, Dokument schließen: Leider konnte die Verbindung"
+    Private Const Vorab = "Achtung, Dokument schließen: Das Dokument wurde noch nicht übertragen"
+
+    Private Shared Function IniText(port As String, Optional names As Boolean = True) As String
+        Return String.Join(vbCrLf, {"[signer]", "XG_ID=7", If(names, "XG_Vorname=Max", ""), If(names, "XG_Nachname=Muster", ""),
+                                    "XG_Mailadresse=max@example.org", "[PrinterSender]", "MessageHost=localhost", "UseIPv6=0",
+                                    "Folder=5000", "databuffer=Puffer", "[Connection]", "WCF_Receiver1=" & port, "WCF_Timeout=30", ""})
+    End Function
+
+    ''' <summary>Pumps the UI thread until done holds (20 s at most).</summary>
+    Private Shared Sub Pump(done As Func(Of Boolean))
+        Dim sw = Diagnostics.Stopwatch.StartNew()
+        While Not done() AndAlso sw.ElapsedMilliseconds < 20000
+            Application.DoEvents()
+        End While
+        Assert.True(done())
+    End Sub
+
+    ''' <summary>The viewer page's button for the Timestamp field; Nothing when the page has none.</summary>
+    Private Shared Function Field(f As Form) As Button
+        Return Ui.All(f).OfType(Of Button).FirstOrDefault(Function(b) b.Name = "Unterschrift_Timestamp")
+    End Function
+
+    ''' <summary>The boxes answered, each starting as given.</summary>
+    Private Shared Sub Boxes(captions As List(Of String), ParamArray starts As String())
+        Assert.Equal(starts.Length, captions.Count)
+        For i = 0 To starts.Length - 1
+            Assert.StartsWith(starts(i), captions(i))
+        Next
+    End Sub
+
+    Private Shared Function Tool(f As Form, name As String) As ToolStripItem
+        Return Ui.Find(Of ToolStrip)(f, "toolStrip2").Items(name)
+    End Function
+
+    ''' <summary>Shows the window as Program does (Application.Run's context) until its page lists the field.</summary>
+    Private Shared Function Open(ini As String) As FormDocumentPDF
+        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
+        Dim f As New FormDocumentPDF With {.infoData = ini, .documentData = File.ReadAllBytes(Path.Combine(Repo, "example", "timestamp.pdf")),
+                                           .RootFolder = Path.Combine(Repo, "src"), .StartSite = Path.Combine(Repo, "src", "Web", "viewer.html")}
+        ' The window looks for its certificate beside the running exe, here the test runner.
+        GetType(FormDocumentPDF).GetField("licFileName", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(f, Path.Combine(Bin, "KeyStore", "ValvaLor.pfx"))
+        f.Show()
+        Pump(Function() Field(f) IsNot Nothing)
+        Return f
+    End Function
+
+    ''' <summary>Clicks the field on the page and pumps until done holds.</summary>
+    Private Shared Sub ClickField(f As Form, done As Func(Of Boolean))
+        Field(f).PerformClick()
+        Pump(done)
+    End Sub
+
+    ''' <summary>Answers FormSign: notes its signer, draws a stroke and presses OK (sign) or Abbrechen.</summary>
+    Private Shared Function SignForm(signers As List(Of String), sign As Boolean) As Action(Of Form)
+        Return Sub(w)
+                   Dim ink = Ui.Find(Of InkSecureSignature)(w, "inkSecureSignature1")
+                   signers.Add(ink.Signer)
+                   If sign Then
+                       Dim raise = Sub(name As String, x As Integer, y As Integer) GetType(Control).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ink, {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
+                       raise("OnMouseDown", 20, 80) : raise("OnMouseMove", 80, 30) : raise("OnMouseMove", 140, 90) : raise("OnMouseUp", 200, 40)
+                   End If
+                   Ui.Press(If(sign, DialogResult.OK, DialogResult.Cancel))(w)
+               End Sub
+    End Function
+
+    ''' <summary>The sign server: takes one package on loopback and returns its entries by name.</summary>
+    Private Shared Function Receive(ByRef port As Integer) As Tasks.Task(Of Dictionary(Of String, Byte()))
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        port = CType(l.LocalEndpoint, IPEndPoint).Port
+        Return Tasks.Task.Run(Function()
+                                  Dim entries As New Dictionary(Of String, Byte())
+                                  Using c = l.AcceptTcpClient(), ms As New MemoryStream
+                                      c.GetStream().CopyTo(ms)
+                                      l.Stop()
+                                      ms.Position = 0
+                                      For Each e In ZipFile.Read(ms)
+                                          Dim o As New MemoryStream
+                                          e.ExtractWithPassword(o, "YOUR_PACKAGE_PASSWORD")
+                                          entries(e.FileName) = o.ToArray()
+                                      Next
+                                  End Using
+                                  Return entries
+                              End Function)
+    End Function
+
+    Private Shared Function Udf(entries As Dictionary(Of String, Byte())) As Ini.IniFile
+        Dim text = Encoding.UTF8.GetString(entries("UDF"))
+        Assert.EndsWith(vbNullChar, text)
+        Return New Ini.IniFile With {.Text = text.TrimEnd(vbNullChar)}
+    End Function
+
+    Private Shared Function PageContent(page As PdfPage) As String
+        Return Encoding.ASCII.GetString(page.Contents.CreateSingleContent().Stream.UnfilteredValue)
+    End Function
+
+    ' Job 1: Load starts the viewer, Shown hands the PDF over; the page lists its field, no box.
+    <Fact>
+    Public Sub OpenHandsPdfToViewer()
+        Dim f As FormDocumentPDF = Nothing
+        Assert.Empty(Ui.Answer(Sub() f = Open(IniText("1"))))
+        Assert.Equal("Seite 1: Unterschrift_Timestamp", Field(f).Text)
+        f.Close()
+    End Sub
+
+    ' Job 2: a click on the field opens FormSign once with the INI's signer; Abbrechen leaves the
+    ' field, a signature is drawn over the field's top edge, the field annotation goes and the
+    ' viewer is reloaded with the stamped PDF.
+    <Fact>
+    Public Sub SignTimestampField()
+        Dim f = Open(IniText("1"))
+        Dim signers As New List(Of String)
+        Assert.Single(Ui.Answer(Sub() ClickField(f, Function() signers.Count = 1), SignForm(signers, False)))
+        Assert.NotNull(Field(f))
+        Assert.Single(Ui.Answer(Sub() ClickField(f, Function() Field(f) Is Nothing), SignForm(signers, True)))
+        Assert.Null(Field(f))
+        Assert.Equal({"Max Muster", "Max Muster"}, signers)
+
+        Dim data As Byte() = Nothing
+        Assert.True(f.SaveDocument(data))
+        Dim page = PdfReader.Open(New MemoryStream(data), PdfDocumentOpenMode.Import).Pages(0)
+        Assert.Equal(0, page.Annotations.Count)
+        ' Field [72 120 300 180]: the image is as wide as the field, at its left edge, its middle on y = 180.
+        Dim m = Regex.Match(PageContent(page), "228 0 0 ([\d.]+) 72 ([\d.]+) cm /I\d+ Do")
+        Assert.True(m.Success)
+        Assert.Equal(180, Val(m.Groups(2).Value) + Val(m.Groups(1).Value) / 2, 1)
+        f.Close()
+    End Sub
+    ' Job 3: "Signieren" sends UDF (the INI, [Signature] IsExecuted=1, the computer), DOC (the
+    ' stamped PDF with its texts, a hidden stamp holding the encrypted signature XML, signed by
+    ' ValvaLor.pfx, AES-256 with accessibility and low-quality printing) and an empty SIGN.
+    <Fact>
+    Public Sub SignierenSendsSignedDocument()
+        Dim port As Integer
+        Dim got = Receive(port)
+        Dim f = Open(IniText(port.ToString))
+        Ui.Answer(Sub() ClickField(f, Function() Field(f) Is Nothing), SignForm(New List(Of String), True))
+        Boxes(Ui.Answer(Sub() Tool(f, "btnSave").PerformClick()), "Alles erledigt: Alle Dokumente wurden hochgeladen")
+        Assert.True(f.IsDisposed)
+        Assert.True(got.Wait(10000))
+        Dim e = got.Result
+        Assert.Equal(0, e("SIGN").Length)
+        Dim u = Udf(e)
+        Assert.Equal({"1", "Max", "30", SystemInformation.ComputerName},
+                     {u.ReadString("Signature", "IsExecuted", ""), u.ReadString("signer", "XG_Vorname", ""), u.ReadString("Connection", "WCF_Timeout", ""), u.ReadString("Computer", "Name", "")})
+
+        ' The signature: PKCS#7 (DER, 30 82 <length>) over the byte ranges, by ValvaLor.pfx's certificate.
+        Dim raw = Encoding.GetEncoding(28591).GetString(e("DOC"))
+        Assert.Matches("/AESV3", raw)
+        Assert.Matches("/P -3388\b", raw)
+        Dim r = Regex.Match(raw, "/ByteRange\s*\[\s*(\d+) (\d+) (\d+) (\d+)")
+        Dim n = Enumerable.Range(1, 4).Select(Function(i) CInt(r.Groups(i).Value)).ToArray()
+        Dim pkcs7 = Enumerable.Range(0, (n(2) - n(1) - 2) \ 2).Select(Function(i) Convert.ToByte(raw.Substring(n(1) + 1 + i * 2, 2), 16)).ToArray()
+        Dim cms As New Pkcs.SignedCms(New Pkcs.ContentInfo(e("DOC").Take(n(1)).Concat(e("DOC").Skip(n(2)).Take(n(3))).ToArray()), True)
+        cms.Decode(pkcs7.Take(4 + pkcs7(2) * 256 + pkcs7(3)).ToArray())
+        cms.CheckSignature(True)
+        Assert.Equal(New X509Certificates.X509Certificate2(Path.Combine(Bin, "KeyStore", "ValvaLor.pfx"), AppConstants.PrimaryValue).Thumbprint,
+                     cms.SignerInfos(0).Certificate.Thumbprint)
+
+        ' PDFsharp would decrypt the signature's plain hex string too, so it reads a copy without it.
+        Dim copy = e("DOC").ToArray()
+        Encoding.ASCII.GetBytes("<>".PadRight(n(2) - n(1))).CopyTo(copy, n(1))
+        Dim doc = PdfReader.Open(New MemoryStream(copy), PdfDocumentOpenMode.Import)
+        Assert.Equal("Sign-App: 30", doc.Info.Title)
+        Assert.Equal("Velnotor Signaturserver", doc.Info.Creator)
+        Dim stamp = doc.Pages(0).Annotations.Cast(Of PdfDictionary).Single(Function(a) a.Elements.GetName("/Subtype") = "/Stamp")
+        Assert.Equal(34, stamp.Elements.GetInteger("/F"))
+        Dim box = Convert.FromBase64String(stamp.Elements.GetString("/Contents"))
+        Using cipher = Aes.Create(), sha = SHA256.Create()
+            cipher.Key = sha.ComputeHash(Encoding.UTF8.GetBytes(AppConstants.SecondaryValue))
+            cipher.IV = box.Take(16).ToArray()
+            Assert.Contains("Max Muster", Encoding.UTF8.GetString(cipher.CreateDecryptor().TransformFinalBlock(box, 16, box.Length - 16)))
+        End Using
+        Assert.Matches("228 0 0 [\d.]+ 72 [\d.]+ cm", PageContent(doc.Pages(0)))
+    End Sub
+
+    ' Job 4: "Abschließen" asks first: No keeps the window; Yes sends UDF only (IsExecuted=0,
+    ' XG_Daten from [PrinterSender] databuffer) and closes it.
+    <Fact>
+    Public Sub AbschliessenSendsUdfOnly()
+        Dim port As Integer
+        Dim got = Receive(port)
+        Dim f = Open(IniText(port.ToString))
+        Boxes(Ui.Answer(Sub() Tool(f, "btnStamp").PerformClick(), Ui.Press(DialogResult.No)), Vorab)
+        Assert.True(f.Visible)
+        Ui.Answer(Sub() Tool(f, "btnStamp").PerformClick(), Ui.Press(DialogResult.Yes))
+        Assert.True(f.IsDisposed)
+        Assert.True(got.Wait(10000))
+        Assert.Equal({"UDF"}, got.Result.Keys)
+        Dim u = Udf(got.Result)
+        Assert.Equal({"0", "Puffer", "max@example.org"},
+                     {u.ReadString("Signature", "IsExecuted", ""), u.ReadString("Signature", "XG_Daten", ""), u.ReadString("signer", "XG_Mailadresse", "")})
+    End Sub
+
+    ' No port: "Signieren" asks whether to close anyway (Yes runs the step again, No closes). A
+    ' send error shows its message and "Sende-Fehler", then the same question. A non-numeric port
+    ' gives its message in both steps; "Abschließen" then keeps the window.
+    <Fact>
+    Public Sub CloseQuestionsAndPortErrors()
+        Dim f = Open(IniText(""))
+        Boxes(Ui.Answer(Sub() Tool(f, "btnSave").PerformClick(), Ui.Press(DialogResult.Yes), Ui.Press(DialogResult.No)), Question, Question)
+        Assert.True(f.IsDisposed)
+
+        Dim closed As New TcpListener(IPAddress.Loopback, 0)
+        closed.Start()
+        Dim port = CType(closed.LocalEndpoint, IPEndPoint).Port
+        closed.Stop()
+        f = Open(IniText(port.ToString))
+        Boxes(Ui.Answer(Sub() Tool(f, "btnSave").PerformClick(), Ui.Press(DialogResult.OK), Ui.Press(DialogResult.OK), Ui.Press(DialogResult.No)),
+              "UDF-Fehler: ", "Alles erledigt: Sende-Fehler", Question)
+        Assert.True(f.IsDisposed)
+
+        f = Open(IniText("x1"))
+        Boxes(Ui.Answer(Sub() Tool(f, "btnStamp").PerformClick(), Ui.Press(DialogResult.Yes), Ui.Press(DialogResult.OK)), Vorab, "Alles erledigt: Konnte Port x1")
+        Assert.True(f.Visible)
+        Boxes(Ui.Answer(Sub() Tool(f, "btnSave").PerformClick(), Ui.Press(DialogResult.OK), Ui.Press(DialogResult.No)), "Alles erledigt: Konnte Port x1", Question)
+        Assert.True(f.IsDisposed)
+    End Sub
+
+    ' The signer: the page's "Angemeldet als <Name> Abmelden" gives the name; any other page text
+    ' gives the INI's first and last name, a single space when the INI has none.
+    <Fact>
+    Public Sub SignerFromPageOrIni()
+        Dim signers As New List(Of String)
+        For Each c In {({"Angemeldet als Erika Beispiel Abmelden", "y"}), ({"Hallo, Angemeldet als Erika Beispiel Abmelden", "y"}), ({"", ""})}
+            Dim f = Open(IniText("1", c(1) <> ""))
+            Ui.Find(Of Label)(f, "user").Text = c(0)
+            Dim before = signers.Count
+            Ui.Answer(Sub() ClickField(f, Function() signers.Count > before), SignForm(signers, False))
+            f.Close()
+        Next
+        Assert.Equal({"Erika Beispiel", "Max Muster", " "}, signers)
+    End Sub
+End Class
