@@ -10,10 +10,17 @@ Public Class DatabaseTests
     Private Shared ReadOnly Port As Integer = CInt(If(Environment.GetEnvironmentVariable("SIGNATURE_DB_PORT"), "5432"))
     Private Shared ReadOnly Pwd As String = Environment.GetEnvironmentVariable("SIGNATURE_DB_PASSWORD")
 
+    ''' <summary>Connects db; a failure's message box is closed and its text fails the test.</summary>
+    Private Shared Sub Connect(db As DatabaseAccess)
+        Dim ok As Boolean
+        Assert.Empty(Ui.Answer(Sub() ok = db.Connect(Host, Port, Pwd)))
+        Assert.True(ok)
+    End Sub
+
     ''' <summary>A connected DatabaseAccess on an emptied table signature.</summary>
     Private Shared Function Connected() As DatabaseAccess
         Dim db As New DatabaseAccess
-        Assert.True(db.Connect(Host, Port, Pwd))
+        Connect(db)
         Sql(db, "delete from signature")
         Return db
     End Function
@@ -40,7 +47,7 @@ Public Class DatabaseTests
     <Fact>
     Public Sub Connect_OpensWithRightPassword_WrongOneShowsMessage()
         Dim db As New DatabaseAccess
-        Assert.True(db.Connect(Host, Port, Pwd))
+        Connect(db)
         Assert.Equal(ConnectionState.Open, db.Connection.State)
         db.Disconnect()
         Assert.Equal(ConnectionState.Closed, db.Connection.State)
@@ -103,7 +110,7 @@ Public Class DatabaseTests
                                               " ID:" & id & LocalizationStringKey.TheValueCouldNotBeExtractedFromTheDatabase
         Assert.Equal({refused(0), refused(-1)}, captions)
         ' Closed connection: the first query fails and its error is shown.
-        Assert.True(db.Connect(Host, Port, Pwd))
+        Connect(db)
         db.Disconnect()
         captions = Ui.Answer(Sub()
                                  results.Add(db.AppendUniqueItems(1, {"x"}))

@@ -112,7 +112,7 @@ Public Class DialogTests
     <Fact>
     Public Sub FormDrawing_UndoRedoClampAndNoBackground()
         Using d As New FormDrawing()
-            Assert.Throws(Of ArgumentException)(Function() d.GetCompleteImage())
+            Assert.Equal(d.pictureBox1.Size, d.GetCompleteImage().Size)
             Dim bg As New Bitmap(200, 100)
             d.BackgroundImage = bg
             Dim colors As New List(Of Integer)

@@ -145,6 +145,7 @@ Public Class PdfWindowTests
         Assert.Equal(180, Val(m.Groups(2).Value) + Val(m.Groups(1).Value) / 2, 1)
         f.Close()
     End Sub
+
     ' Job 3: "Signieren" sends UDF (the INI, [Signature] IsExecuted=1, the computer), DOC (the
     ' stamped PDF with its texts, a hidden stamp holding the encrypted signature XML, signed by
     ' ValvaLor.pfx, AES-256 with accessibility and low-quality printing) and an empty SIGN.
@@ -241,9 +242,9 @@ Public Class PdfWindowTests
     <Fact>
     Public Sub SignerFromPageOrIni()
         Dim signers As New List(Of String)
-        For Each c In {({"Angemeldet als Erika Beispiel Abmelden", "y"}), ({"Hallo, Angemeldet als Erika Beispiel Abmelden", "y"}), ({"", ""})}
-            Dim f = Open(IniText("1", c(1) <> ""))
-            Ui.Find(Of Label)(f, "user").Text = c(0)
+        For Each c In {("Angemeldet als Erika Beispiel Abmelden", True), ("Hallo, Angemeldet als Erika Beispiel Abmelden", True), ("", False)}
+            Dim f = Open(IniText("1", c.Item2))
+            Ui.Find(Of Label)(f, "user").Text = c.Item1
             Dim before = signers.Count
             Ui.Answer(Sub() ClickField(f, Function() signers.Count > before), SignForm(signers, False))
             f.Close()

@@ -5,7 +5,7 @@ set -euo pipefail
 cd "$(dirname "$0")/.."
 ver=$(ls /etc/postgresql | sort -n | tail -1)
 pg_ctlcluster "$ver" main start 2>/dev/null || true
-su postgres -c "psql -q -v ON_ERROR_STOP=1" <<SQL
+su postgres -c "psql -q -v ON_ERROR_STOP=1 -p ${SIGNATURE_DB_PORT:-5432}" <<SQL
 DROP DATABASE IF EXISTS bellabex;
 DROP ROLE IF EXISTS bellabex;
 CREATE ROLE bellabex LOGIN PASSWORD '${SIGNATURE_DB_PASSWORD}';

@@ -724,10 +724,9 @@ Public Class FormDocument
                     Dim nodeRes As XmlNode = Me.GetXMLNodeByAttributeValue(docRessource.DocumentElement, "Relationship", "Id", imgRessource)
                     Dim Target As String = nodeRes.Attributes("Target").Value
 
-                    ' The package key is "word" plus Target without its first character, so the
-                    ' lookup expects a target with a leading slash. "/media/image1.png" becomes
-                    ' "word/media/image1.png".
-                    Dim ImageStream As New MemoryStream(ls("word" + Target.Remove(0, 1)))
+                    ' The package key is "word" plus Target, so the lookup expects a target with
+                    ' a leading slash. "/media/image1.png" becomes "word/media/image1.png".
+                    Dim ImageStream As New MemoryStream(ls("word" + Target))
 
                     ImageStream.Position = 0
 

@@ -19,6 +19,7 @@ Public Class FormDrawing
 
         my_Bitmap = New Bitmap(pictureBox1.Width, pictureBox1.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
         pictureBox1.BackgroundImage = New Bitmap(pictureBox1.Width, pictureBox1.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+        imageWidth = pictureBox1.Width : imageHeight = pictureBox1.Height
         Dim g As Graphics = Graphics.FromImage(pictureBox1.BackgroundImage)
         g.Clear(Color.White)
         g.Dispose()
@@ -283,8 +284,8 @@ Public Class FormDrawing
 
     ''' <summary>
     ''' This flattens the background and strokes into an opaque image at the background's size.
-    ''' BackgroundImage must be set first, otherwise the size is 0 by 0 and the Bitmap constructor
-    ''' throws. The result belongs to the form, and the next call disposes it.
+    ''' Without a BackgroundImage set, it has the size of the blank background made in New.
+    ''' The result belongs to the form, and the next call disposes it.
     ''' </summary>
     Public Function GetCompleteImage() As Bitmap
 

@@ -22,7 +22,7 @@ Public Class FormGender
 
     Public Property Value() As String
         Get
-            Return "" & comboBoxSelect.Text & ""
+            Return "[" & ResourceStrings.LookupString(19347) & comboBoxSelect.Text & "]"
         End Get
         Set(ByVal value As String)
             If value.Length > 0 Then

@@ -1,2 +1,2 @@
-// Hands the PDF to the viewer page; FormDocumentPDF replaces {Data} with the PDF as a Base64 string.
+// Hands the PDF to the viewer page; FormDocumentPDF puts the PDF, a quoted Base64 string, in place of the placeholder.
 signer.load({Data});

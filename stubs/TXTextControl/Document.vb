@@ -23,6 +23,8 @@ Namespace TXTextControl
         Public Field As TextField
         Public Cell As TableCell
         Public Selected As Boolean
+        ''' <summary>Left edge of each character of Text (screen drawing places them one by one).</summary>
+        Public Xs As Integer()
     End Class
 
     ''' <summary>A line of the main text: characters Start..Start+Length, Xs = left edge of each.</summary>
@@ -171,6 +173,13 @@ Namespace TXTextControl
             Return lay
         End Function
 
+        ''' <summary>An image's size, made smaller (same ratio) to fit the width and a page.</summary>
+        Private Shared Function Fit(im As Image, width As Integer) As Size
+            Dim sz = im.SizeTwips
+            Dim f = Math.Min(1.0, Math.Min(width / sz.Width, (LinesPerPage - 2) * SlotHeight / sz.Height))
+            Return New Size(CInt(sz.Width * f), CInt(sz.Height * f))
+        End Function
+
         Private Shared Function ImagesAt(part As TextPart, p As Integer) As IEnumerable(Of Image)
             Return part.Pics.Where(Function(i) Not i.Absolute AndAlso i.mPos = p)
         End Function
@@ -206,7 +215,7 @@ Namespace TXTextControl
                     Dim p = ls
                     Dim wrapped = False
                     Do
-                        x += ImagesAt(part, p).Sum(Function(i) i.SizeTwips.Width)
+                        x += ImagesAt(part, p).Sum(Function(i) Fit(i, width).Width)
                         xs.Add(x)
                         If p >= pe Then Exit Do
                         Dim w = Measure.CharWidth(text(p), part.Fmts(p))
@@ -216,7 +225,7 @@ Namespace TXTextControl
                                 xs.RemoveRange(sp + 1 - ls + 1, xs.Count - (sp + 1 - ls + 1))
                                 p = sp + 1
                             End If
-                            xs(xs.Count - 1) -= ImagesAt(part, p).Sum(Function(i) i.SizeTwips.Width)
+                            xs(xs.Count - 1) -= ImagesAt(part, p).Sum(Function(i) Fit(i, width).Width)
                             wrapped = True
                             Exit Do
                         End If
@@ -231,7 +240,7 @@ Namespace TXTextControl
                     Next
                     If le = ls Then textH = Math.Max(textH, pf.FontSize * 24)
                     Dim pics = part.Pics.Where(Function(i) Not i.Absolute AndAlso inLine(i.mPos)).ToList()
-                    Dim h = Math.Max(textH, If(pics.Count = 0, 0, pics.Max(Function(i) i.SizeTwips.Height)))
+                    Dim h = Math.Max(textH, If(pics.Count = 0, 0, pics.Max(Function(i) Fit(i, width).Height)))
                     Dim tables = part.TableList.Where(Function(t) inLine(t.mPos)).ToList()
                     Dim frames = part.Frames.Where(Function(f) inLine(f.AnchorPos)).ToList()
                     Dim blockH = tables.Sum(Function(t) t.Grid.Count * RowHeight + 120) + frames.Sum(Function(f) f.Size.Height + 120)
@@ -274,12 +283,13 @@ Namespace TXTextControl
                             End While
                         End If
                         Dim s = If(pn Is Nothing, text.Substring(rs, re - rs), CStr(If(pn.ShowNumberOfPages, pageCount, lay.Page + pn.StartNumber - 1)))
-                        lay.Boxes.Add(New Box With {.Kind = BoxKind.Text, .Page = page, .R = New Rectangle(xs(rs - ls), lineY, xs(re - ls) - xs(rs - ls), textH), .Text = s, .Fmt = part.Fmts(rs)})
+                        lay.Boxes.Add(New Box With {.Kind = BoxKind.Text, .Page = page, .R = New Rectangle(xs(rs - ls), lineY, xs(re - ls) - xs(rs - ls), textH), .Text = s, .Fmt = part.Fmts(rs),
+                                      .Xs = If(pn Is Nothing, xs.GetRange(rs - ls, re - rs).ToArray(), Nothing)})
                         rs = re
                     End While
                     For Each im In pics
-                        Dim sz = im.SizeTwips
-                        lay.Boxes.Add(New Box With {.Kind = BoxKind.Picture, .Page = page, .R = New Rectangle(xs(im.mPos - ls) - ImagesAt(part, im.mPos).SkipWhile(Function(i) i IsNot im).Sum(Function(i) i.SizeTwips.Width), lineY, sz.Width, sz.Height), .Img = im})
+                        Dim sz = Fit(im, width)
+                        lay.Boxes.Add(New Box With {.Kind = BoxKind.Picture, .Page = page, .R = New Rectangle(xs(im.mPos - ls) - ImagesAt(part, im.mPos).SkipWhile(Function(i) i IsNot im).Sum(Function(i) Fit(i, width).Width), lineY, sz.Width, sz.Height), .Img = im})
                     Next
                     Dim by = lineY + h + 60
                     For Each t In tables

@@ -98,8 +98,9 @@ Namespace TXTextControl
         Public Sub New()
         End Sub
 
+        ' The control keeps its own copy: callers dispose their bitmap after adding it.
         Public Sub New(image As Drawing.Image)
-            Bmp = image
+            Bmp = New Bitmap(image)
         End Sub
 
         ''' <summary>Setting it loads the picture from the file.</summary>

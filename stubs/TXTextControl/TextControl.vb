@@ -81,7 +81,12 @@ Namespace TXTextControl
             End Get
             Set(value As String)
                 If Doc Is Nothing Then Return
-                Doc.Main.Edit(0, Doc.Main.Chars.Length, If(value, ""), Doc.Main.DefaultFormat)
+                Dim m = Doc.Main
+                m.Fields.Clear()
+                m.Pics.Clear()
+                m.Frames.Clear()
+                m.TableList.Clear()
+                m.Edit(0, m.Chars.Length, If(value, ""), m.DefaultFormat)
                 Doc.Main.Selection.Start = 0
             End Set
         End Property
@@ -352,7 +357,13 @@ Namespace TXTextControl
                             End Using
                         End If
                         Using br As New SolidBrush(b.Fmt.ForeColor)
-                            g.DrawString(b.Text, Measure.WorldFont(b.Fmt), br, b.R.X, b.R.Y, Measure.TypoFormat)
+                            If b.Xs Is Nothing Then
+                                g.DrawString(b.Text, Measure.WorldFont(b.Fmt), br, b.R.X, b.R.Y, Measure.TypoFormat)
+                            Else
+                                For i = 0 To b.Text.Length - 1
+                                    g.DrawString(b.Text(i), Measure.WorldFont(b.Fmt), br, b.Xs(i), b.R.Y, Measure.TypoFormat)
+                                Next
+                            End If
                         End Using
                     Case BoxKind.Picture
                         If b.Img.Bmp IsNot Nothing Then g.DrawImage(b.Img.Bmp, b.R)

@@ -94,6 +94,21 @@ Namespace TXTextControl
         ''' <summary>Replaces length characters at start by text; fields, images, frames and tables move with the text.</summary>
         Friend Sub Edit(start As Integer, length As Integer, text As String, fmt As CharFormat)
             Dim delta = text.Length - length
+            ' What sits inside a deleted range goes with it.
+            If length > 0 Then
+                Dim gone = Function(p As Integer) p >= start AndAlso p < start + length
+                For Each f In Fields.Where(Function(x) x.mStart >= start AndAlso x.mStart + x.mLength <= start + length AndAlso (x.mLength > 0 OrElse x.mStart > start)).ToList()
+                    f.mText = f.Text
+                    f.Owner = Nothing
+                    Fields.Remove(f)
+                Next
+                For Each i In Pics.Where(Function(x) Not x.Absolute AndAlso gone(x.mPos)).ToList()
+                    i.Owner = Nothing
+                    Pics.Remove(i)
+                Next
+                Frames.RemoveAll(Function(f) gone(f.AnchorPos))
+                TableList.RemoveAll(Function(t) gone(t.mPos))
+            End If
             Chars.Remove(start, length).Insert(start, text)
             Fmts.RemoveRange(start, length)
             Fmts.InsertRange(start, Enumerable.Repeat(fmt, text.Length))
@@ -151,7 +166,9 @@ Namespace TXTextControl
 
         Friend Sub SetFieldText(f As TextField, value As String)
             Dim s = f.mStart
+            Fields.Remove(f)
             Edit(s, f.mLength, value, FormatAt(s, f.mLength))
+            Fields.Add(f)
             f.mStart = s
             f.mLength = value.Length
         End Sub
@@ -265,6 +282,7 @@ Namespace TXTextControl
                 For i = Start To Start + Length - 1
                     mPart.Fmts(i) = mPart.Fmts(i).With_(change)
                 Next
+                Pending = Nothing
                 If mPart.Doc IsNot Nothing Then mPart.Doc.Changed()
             End If
         End Sub
@@ -275,7 +293,8 @@ Namespace TXTextControl
             For i = s To e - 1
                 mPart.Fmts(i) = mPart.Fmts(i).With_(change)
             Next
-            Pending = InsertFormat().With_(change)
+            ' With nothing selected, text typed next gets the list format too.
+            Pending = If(Length = 0, InsertFormat().With_(change), Nothing)
             If mPart.Doc IsNot Nothing Then mPart.Doc.Changed()
         End Sub
 

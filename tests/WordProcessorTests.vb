@@ -1,0 +1,397 @@
+' The jobs of ControlTextView and TXReplaceContainer (issue 4) on the word-processor stand-in,
+' through the program's own members: one test per job, then the rules of the .tx format, of edits
+' and of the PDF/.docx output.
+Imports SignatureServer
+Imports TextEditor
+Imports TXTextControl
+
+Public Class WordProcessorTests
+
+    Private Shared Function Tmp(ext As String) As String
+        Return Path.Combine(Path.GetTempPath(), "wp_" & Guid.NewGuid().ToString("N") & ext)
+    End Function
+
+    Private Shared Function Png64(w As Integer, h As Integer) As String
+        Using b As New Bitmap(w, h), ms As New MemoryStream()
+            b.Save(ms, Imaging.ImageFormat.Png)
+            Return Convert.ToBase64String(ms.ToArray())
+        End Using
+    End Function
+
+    ''' <summary>A view on a hand-written .tx file.</summary>
+    Private Shared Function View(tx As String) As ControlTextView
+        Dim f = Tmp(".tx")
+        File.WriteAllText(f, tx)
+        Dim v As New ControlTextView()
+        Assert.True(v.Document_LoadFromFile(f))
+        Return v
+    End Function
+
+    Private Shared Function TxOf(tx As TextControl) As String
+        Dim b As Byte() = Nothing
+        tx.Save(b, BinaryStreamType.InternalUnicodeFormat)
+        Return Text.Encoding.UTF8.GetString(b)
+    End Function
+
+    Private Shared Function Fields(tx As TextControl) As List(Of ApplicationField)
+        Return tx.ApplicationFields.Cast(Of ApplicationField).ToList()
+    End Function
+
+    <Fact>
+    Public Sub Files_NewLoadSaveAndChangedQuestion()
+        Dim v = View("Hallo [[text name=""S17455"" id=""3""|S17455]]" & vbLf & "@header" & vbLf & "Kopf")
+        Assert.Equal("Hallo S17455", v.textControl1.Text)
+        Dim path = Tmp(".tx")
+        Assert.True(v.Document_SaveAs(path))
+        Assert.Equal(path, v.Document_FileName)
+        Dim w As New ControlTextView()
+        Assert.True(w.Document_LoadFromFile(path))
+        Assert.Equal(TxOf(v.textControl1), TxOf(w.textControl1))
+        Assert.Equal(3, Fields(w.textControl1).Single().ID)
+        ' Loading from memory renumbers the images 0, 1, ...
+        Dim img = "[[image id=""7"" data=""" & Png64(2, 2) & """]]"
+        Assert.True(w.Document_LoadFromMemory(Text.Encoding.UTF8.GetBytes("a" & img & "b" & img), BinaryStreamType.InternalUnicodeFormat))
+        Assert.Equal({0, 1}, w.textControl1.Images.Cast(Of TXTextControl.Image).Select(Function(i) i.ID))
+        Assert.False(w.Document_LoadFromMemory(Nothing, BinaryStreamType.InternalUnicodeFormat))
+        ' Save needs a folder in the name.
+        w.Document_FileName = "ohne.tx"
+        Assert.False(w.Document_Save())
+        w.Document_FileName = path
+        w.textControl1.Text = "neu"
+        Assert.True(w.Document_Save())
+        Assert.Equal("neu", File.ReadAllText(path))
+        ' A changed document asks first; No discards.
+        w.Document_Changed = True
+        Assert.Equal({"Warnung!: Änderungen vorhanden!" & vbLf & "Dokument speichern?"}, Ui.Answer(Sub() w.Document_New(), Ui.Press(DialogResult.No)))
+        Assert.Equal("", w.textControl1.Text)
+        Assert.Equal("S19981", w.Document_FileName)
+        ' Document_New leaves the flag set, so loading asks again.
+        Assert.Equal({"Warnung!: Änderungen vorhanden!" & vbLf & "Dokument speichern?", "Fehler: Dokument /nicht/da.tx konnte nicht geöffnet werden!"},
+                     Ui.Answer(Sub() Assert.False(w.Document_Load("/nicht/da.tx")), Ui.Press(DialogResult.No)))
+    End Sub
+
+    <Fact>
+    Public Sub Insertions_HeaderFooterMainFrameCheckboxPagebreak()
+        Dim v As New ControlTextView()
+        Dim tx = v.textControl1
+        v.InsertTextInMain("Haupt")
+        v.InsertTextInHeader("Kopf")
+        v.InsertTextInFooter("Fuß")
+        ' Shown header: InsertTextInSelection writes there, not in the main text.
+        v.Document_ShowHeader()
+        v.InsertTextInSelection("!")
+        Dim hf = tx.Sections.GetItem().HeadersAndFooters
+        Assert.Equal(0, hf.GetItem(HeaderFooterType.Header).Find("Kopf!", 0, FindOptions.MatchCase))
+        Assert.Equal(0, hf.GetItem(HeaderFooterType.Footer).Find("Fuß", 0, FindOptions.MatchCase))
+        Assert.Equal("Haupt", tx.Text)
+        tx.InputPosition = New InputPosition(5)
+        v.InsertTextInSelection(" Text")
+        v.Document_InsertTextFrame()
+        Assert.Single(tx.TextFrames.Cast(Of TextFrame))
+        v.Document_InsertCheckbox()
+        Dim cb = Fields(tx).Single()
+        Assert.Equal("TXClasses.Components.FormatComponents.FormCheckBox", cb.TypeName)
+        Assert.Equal("Haupt Text" & New FontInstaller().GetFontInfo().Label, tx.Text)
+        Assert.Equal(1, tx.Pages)
+        Ui.Answer(Sub() v.Document_InsertManuellPagechange(), Ui.Press(DialogResult.OK))
+        Assert.Equal(2, tx.Pages)
+        Ui.Answer(Sub() v.Document_InsertManuellPagechange(), Ui.Press(DialogResult.Cancel))
+        Assert.Equal(2, tx.Pages)
+    End Sub
+
+    <Fact>
+    Public Sub Tables_InsertChangeRemoveOnlyAtInputPosition()
+        Dim v As New ControlTextView()
+        Dim tx = v.textControl1
+        v.InsertTextInMain("Vor" & vbLf)
+        Dim rows = Function() System.Text.RegularExpressions.Regex.Matches(TxOf(tx), "row=""([^""]*)""").Cast(Of System.Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value.Split("|"c).Length).ToArray()
+        Ui.Answer(Sub() v.Document_TabelleEinfuegen_Tabelle(),
+                  Sub(f)
+                      DirectCast(f, FormInsertTable).TopNumeric.Value = 3
+                      DirectCast(f, FormInsertTable).BottomNumeric.Value = 2
+                      Ui.Press(DialogResult.OK)(f)
+                  End Sub)
+        Assert.Equal({2, 2, 2}, rows())
+        v.Document_TabelleEinfuegen_SpalteRechts()
+        v.Document_TabelleEinfuegen_ZeileUnterhalb()
+        Assert.Equal({3, 3, 3, 3}, rows())
+        v.Document_TabelleAuswaehlen_Zeile()
+        v.Document_TabelleZellenVerbinden()
+        Assert.Contains("spans=""3""", TxOf(tx))
+        Assert.Equal(9638 \ 3 * 3, tx.Tables.GetItem().Cells.GetItem().Width)
+        v.Document_TabelleZellenSpalten()
+        Assert.Equal({3, 3, 3, 3}, rows())
+        v.Document_TabelleAuswaehlen_Unterhalb()
+        Assert.Equal({3, 3, 3, 3}, rows())
+        Assert.Equal(2, System.Text.RegularExpressions.Regex.Matches(TxOf(tx), "\[\[table").Count)
+        v.Document_TabelleLoeschen_Spalte()
+        v.Document_TabelleLoeschen_Zelle()
+        Assert.Equal({1, 3, 3, 3}, rows())
+        v.Document_TabelleLoeschen_Tabelle()
+        Assert.Equal({3, 3, 3}, rows())
+        v.Document_TabelleGitter()
+        Assert.False(tx.Tables.GridLines)
+        ' Away from a table every command leaves the document alone.
+        tx.InputPosition = New InputPosition(0)
+        Dim before = TxOf(tx)
+        v.Document_TabelleEinfuegen_SpalteLinks()
+        v.Document_TabelleEinfuegen_ZeileOberhalb()
+        v.Document_TabelleLoeschen_Zeile()
+        v.Document_TabelleLoeschen_Tabelle()
+        v.Document_TabelleAuswaehlen_Tabelle()
+        v.Document_TabelleZellenVerbinden()
+        v.Document_TabelleSpalten_Oberhalb()
+        v.Document_TabelleEigenschaften()
+        Assert.Equal(before, TxOf(tx))
+    End Sub
+
+    <Fact>
+    Public Sub ListsIndentAndColours()
+        Dim v As New ControlTextView()
+        Dim tx = v.textControl1
+        v.InsertTextInMain("eins" & vbLf & "zwei")
+        tx.SelectAll()
+        Dim lf = tx.Selection.ListFormat
+        v.Document_Format123()
+        Assert.Equal(ListType.Numbered, lf.Type)
+        Assert.Equal(NumberFormat.ArabicNumbers, lf.NumberFormat)
+        v.Document_FormatI_II_III()
+        Assert.Equal(NumberFormat.CapitalRomanNumbers, lf.NumberFormat)
+        v.Document_FormatABC2()
+        Assert.Equal(NumberFormat.Letters, lf.NumberFormat)
+        v.Document_FormatEinruecken()
+        Assert.Equal(2, lf.Level)
+        Assert.Equal(lf.HangingIndent, lf.LeftIndent)
+        v.Document_FormatAusrücken()
+        v.Document_FormatAusrücken()
+        Assert.Equal(1, lf.Level)
+        Assert.Equal(0, lf.LeftIndent)
+        v.Document_FormatBullets()
+        Assert.Equal(ListType.Bulleted, lf.Type)
+        ' The colour dialog's choice (the n-th base colour, clicked) goes to the selection.
+        Dim picked As Color
+        Dim pick = Function(n As Integer) CType(Sub(f As Form)
+                                                    Dim colorOf = Function(x As Control) CType(x.GetType().GetProperty("InternalColor").GetValue(x), Color)
+                                                    Dim c = Ui.All(f).Where(Function(x) x.GetType().Name = "SmallColorControl" AndAlso colorOf(x).A = 255).ElementAt(n)
+                                                    picked = colorOf(c)
+                                                    GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
+                                                    Ui.All(f).OfType(Of Button).First(Function(b) b.Text = "OK").PerformClick()
+                                                End Sub, Action(Of Form))
+        Ui.Answer(Sub() v.Document_FormatTextfarbe(), pick(1))
+        Dim fore = picked
+        Assert.Equal(fore.ToArgb(), tx.Selection.ForeColor.ToArgb())
+        Ui.Answer(Sub() v.Document_FormatTexthintergrundfarbe(), pick(2))
+        Assert.Equal(picked.ToArgb(), tx.Selection.TextBackColor.ToArgb())
+        Assert.NotEqual(fore.ToArgb(), picked.ToArgb())
+        Ui.Answer(Sub() v.Document_FormatTextfarbe(), Ui.Press(DialogResult.Cancel))
+        Assert.Equal(fore.ToArgb(), tx.Selection.ForeColor.ToArgb())
+    End Sub
+
+    <Fact>
+    Public Sub GotoPageAndModes()
+        Dim v = View("Seite eins[[pagebreak]]" & vbLf & "Seite zwei")
+        Dim tx = v.textControl1
+        Assert.Equal(2, tx.Pages)
+        Dim changed = 0
+        v.OnPageChanged = Sub(s, e) changed += 1
+        v.GotoPage(2)
+        Assert.Equal(2, tx.InputPosition.Page)
+        Assert.Equal(11, tx.InputPosition.TextPosition)
+        Assert.Equal(1, changed)
+        Assert.Equal({": Keine Seite gefunden."}, Ui.Answer(Sub() v.GotoPage(3)))
+        Assert.Equal({": Keine Seite gefunden."}, Ui.Answer(Sub() v.GotoPage(0)))
+        v.ViewMode = ControlTextView.ViewModeEnum.Email
+        Assert.Equal(ViewMode.SimpleControl, tx.ViewMode)
+        v.ViewMode = ControlTextView.ViewModeEnum.Word
+        Assert.Equal(ViewMode.PageView, tx.ViewMode)
+        tx.EditMode = EditMode.Edit
+        v.DisableEditing()
+        Assert.Equal(EditMode.ReadAndSelect, tx.EditMode)
+    End Sub
+
+    <Fact>
+    Public Sub SendResults_CheckboxesRemarksAnamneseAndClearing()
+        Dim v = View("[[checkbox name=""Einwilligung"" checked=""1""|x]][[checkbox name=""Leer""|x]][[checkbox name="" "" checked=""1""|x]]" & vbLf &
+                     "[[text name=""S19127EinwilligungS19147""|Keine Allergien]] [[text name=""Bemerkung"" id=""2""|Lehrer]] [[text name=""S17455""|S17455]] [[text name=""S17436""|S17436]]")
+        v.xmlDocument.LoadXml("<S18957><e S19047=""""><S18948>2</S18948><S18971>S19061</S18971><S18961>Beruf</S18961><S19005 S18992="""">Lehrer</S19005></e></S18957>")
+        Assert.Equal({"Einwilligung"}, v.GetCheckboxText())
+        Assert.Equal("Keine Allergien", v.GetBemerkungText("Einwilligung"))
+        Assert.Equal("", v.GetBemerkungText("Fehlt"))
+        Assert.Equal({"Beruf: Lehrer"}, v.GetAnamneseText())
+        v.ClearFormTextApplicationFields()
+        Assert.Equal({"Keine Allergien", "Lehrer", "", ""}, Fields(v.textControl1).Where(Function(f) f.TypeName.EndsWith("FormTextField")).Select(Function(f) f.Text))
+    End Sub
+
+    <Fact>
+    Public Sub Kiosk_StepsThroughSectionsKeepsEditsAndBuildsOneDocument()
+        Dim v = View("Intro $PRG_SAA##Teil eins.$_PRG_SAA## Mitte $PRG_SAA##Teil zwei.$_PRG_SAA## Ende")
+        Dim tx = v.textControl1
+        Using f As New Form()
+            f.Controls.Add(v)
+            f.Show()
+            v.CheckForKiosk()
+            Assert.True(v.kioskMode)
+            Assert.True(Ui.Find(Of Panel)(v, "S21699").Visible)
+            Assert.Equal("Teil eins", tx.Text)
+            tx.Selection.Start = 9
+            tx.Selection.Text = " neu"
+            Ui.Find(Of Button)(v, "S21729").PerformClick()
+            Assert.Equal("Teil zwei", tx.Text)
+            Ui.Find(Of Button)(v, "S21729").PerformClick()
+            Assert.Equal("Teil zwei", tx.Text)
+            Ui.Find(Of Button)(v, "S21518").PerformClick()
+            Assert.Equal("Teil eins neu", tx.Text)
+            Dim joined As Byte() = Nothing
+            v.BuildDocument(joined, BinaryStreamType.InternalUnicodeFormat)
+            Assert.Equal("Teil eins neuTeil zwei", Text.Encoding.UTF8.GetString(joined))
+            v.BuildDocument(joined, BinaryStreamType.AdobePDF)
+            Assert.Equal(1, PdfSharp.Pdf.IO.PdfReader.Open(New MemoryStream(joined), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import).PageCount)
+        End Using
+        ' Without marked sections nothing changes.
+        Dim w = View("ohne Abschnitte")
+        w.CheckForKiosk()
+        Assert.False(w.kioskMode)
+        Assert.Equal("ohne Abschnitte", w.textControl1.Text)
+    End Sub
+
+    <Fact>
+    Public Sub ReplaceText_EachTypeSectionAndCount()
+        Dim tx As New TextControl With {.Text = "Hallo <N>, <N>! PIN <P>. <B> <S> <S> <X> <X> <X>"}
+        tx.Sections.GetItem().HeadersAndFooters.Add(HeaderFooterType.Header)
+        tx.Sections.GetItem().HeadersAndFooters.GetItem(HeaderFooterType.Header).Selection.Text = "<N> Seite <#>"
+        Dim rc As New TXReplaceContainer With {.serverTextControl = tx}
+        Dim replace = Function(p As ReplaceTextParameters) rc.ReplaceText(p)
+        Assert.Equal(2, replace(New ReplaceTextParameters With {.findText = "<N>", .newText = "Max", .SectionType = ReplaceSectionType.SectionMainText}))
+        Assert.StartsWith("Hallo Max, Max!", tx.Text)
+        Assert.Contains("<N> Seite", TxOf(tx))
+        Assert.Equal(1, replace(New ReplaceTextParameters With {.findText = "<N>", .newText = "Max"}))
+        Assert.Equal(1, replace(New ReplaceTextParameters With {.findText = "<P>", .newText = "1234", .Visible = False}))
+        tx.Selection.Start = tx.Text.IndexOf("1234")
+        tx.Selection.Length = 4
+        Assert.Equal(tx.BackColor, tx.Selection.ForeColor)
+        Assert.Equal(1, replace(New ReplaceTextParameters With {.findText = "<B>", .Type = ReplaceTextType.Bitmap, .Bitmap = New Bitmap(10, 10), .ScaleWidth = 50, .ScaleHeight = 40}))
+        Dim im = tx.Images.Cast(Of TXTextControl.Image).Single()
+        Assert.Equal({50, 40, tx.Text.IndexOf("PIN") + 10}, {im.HorizontalScaling, im.VerticalScaling, im.TextPosition})
+        Assert.Equal(2, replace(New ReplaceTextParameters With {.findText = "<S>", .Type = ReplaceTextType.Signature, .newText = "Max M."}))
+        Assert.Equal({"S17436:S17436:0:Max M.", "S17436:S17436:1:Max M."}, Fields(tx).Select(Function(f) f.Name & ":" & f.Text & ":" & f.ID & ":" & New DocumentServer.Fields.FormText(f).HelpText))
+        Assert.Equal(1, replace(New ReplaceTextParameters With {.findText = "<#>", .Type = ReplaceTextType.PageNumber}))
+        Assert.Contains("[[page|1]]", TxOf(tx))
+        Assert.Contains("[[pages|1]]", TxOf(tx))
+        Assert.Equal(2, replace(New ReplaceTextParameters With {.findText = "<X>", .newText = "x", .ReplaceCount = 2}))
+        Assert.EndsWith("x x <X>", tx.Text)
+        Assert.Equal(1, replace(New ReplaceTextParameters With {.findText = "<X>", .newText = "DUPLIKAT", .Type = ReplaceTextType.Duplikat, .duplikatPosition = DuplikatPosition.DuplikatText}))
+        Assert.Equal("S176351", Fields(tx).Last().Name)
+    End Sub
+
+    <Fact>
+    Public Sub FindTextHtmlAndFileHelpers()
+        Dim tx As New TextControl With {.Text = "{a} {b} {a} aaa"}
+        Dim rc As New TXReplaceContainer With {.serverTextControl = tx}
+        Dim list As New List(Of String)
+        Assert.Equal(3, rc.FindText("{", "}", list))
+        Assert.Equal({"{a}", "{b}"}, list)
+        Assert.Equal(2, rc.FindText("aa"))
+        Dim found As New List(Of String)
+        rc.FindVariablen(New List(Of String) From {"{b}", "{c}"}, found)
+        Assert.Equal({"{b}"}, found)
+        Assert.Equal("Wert", rc.ExtractParameter("Name<Wert>"))
+        Assert.Equal("", rc.ExtractParameter("Name"))
+        Dim s = "x {1} {1}"
+        Dim simple As New List(Of String)
+        Assert.Equal(2, TXReplaceContainer.FindText_SimpleText(s, "{", "}", simple))
+        Assert.Equal({"{1}"}, simple)
+        TXReplaceContainer.FindVariablen_SimpleText(s, New List(Of String) From {"{1}", "{2}"}, found)
+        Assert.Equal({"{1}"}, found)
+        rc.SetHTML("<html><body><p>Eins</p><p>Zwei &amp; drei</p></body></html>")
+        Assert.Equal("Eins" & vbCrLf & "Zwei & drei", rc.GetText())
+        Assert.Contains("<p>Zwei &amp; drei</p>", rc.GetHTML())
+        Dim path = Tmp(".pdf")
+        Assert.True(rc.ByteArrayToFile(path, {1, 2}))
+        Assert.Single(Ui.Answer(Sub() Assert.False(rc.SaveSignedPDF(path))))
+        Assert.Throws(Of EntryPointNotFoundException)(Function() rc.AddNeccesaryFont("/usr/share/fonts/truetype/dejavu/DejaVuSans.ttf"))
+        Assert.Throws(Of EntryPointNotFoundException)(Function() rc.RemoveNeccesaryFont("/usr/share/fonts/truetype/dejavu/DejaVuSans.ttf"))
+    End Sub
+
+    <Fact>
+    Public Sub TxFormat_HandWrittenFileSurvivesSaveAndBadTokensFail()
+        Dim png = Png64(3, 2)
+        Dim tx = "@@ Titel [[lb]]x]]" & vbLf &
+                 "[[format font=""Courier New"" size=""12"" color=""#FF0000"" back=""#FFFF00"" list=""Numbered"" number=""RomanNumbers"" level=""2"" indent=""360""]]Liste[[format]]" & vbLf &
+                 "[[text name=""N"" id=""4"" help=""H"" status=""St"" enabled=""0"" editable=""0""|a&#124;b]] [[checkbox name=""C"" checked=""1""|x]][[image name=""Bild"" id=""1"" hscale=""50"" data=""" & png & """]]" & vbLf &
+                 "[[table row=""A|B"" spans=""2,1"" row=""C|D&#124;E""]][[pagebreak]]" & vbLf &
+                 "Ende[[image name=""Fix"" id=""0"" x=""100"" y=""200"" page=""2"" data=""" & png & """]]" & vbLf &
+                 "@header" & vbLf & "Seite [[page|1]] von [[pages|1]]" & vbLf &
+                 "@footer" & vbLf & "Fuß" & vbLf &
+                 "@frame pos=""3"" width=""2268"" height=""1000""" & vbLf & "Rahmen"
+        Dim v = View(tx)
+        Dim path = Tmp(".tx")
+        Assert.True(v.Document_SaveToFile(path))
+        Assert.Equal(tx, File.ReadAllText(path))
+        Assert.Equal(2, v.textControl1.Pages)
+        Assert.Equal("@ Titel [[x]]", v.textControl1.Text.Split(ChrW(10))(0))
+        For Each bad In {"[[unbekannt]]", "[[text name=""x""|offen", "@kapitel"}
+            File.WriteAllText(path, bad)
+            Assert.False(v.Document_LoadFromFile(path))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Edits_FieldsAndImagesMoveWithText_FindRules()
+        Dim v = View("ab[[text name=""F""|xy]]cd[[image data=""" & Png64(2, 2) & """]]ef")
+        Dim tx = v.textControl1
+        Dim f = Fields(tx).Single()
+        Dim im = tx.Images.Cast(Of TXTextControl.Image).Single()
+        Assert.Equal({3, 6}, {f.Start, im.TextPosition})
+        tx.Selection.Start = 0
+        tx.Selection.Text = "123"
+        Assert.Equal({6, 9}, {f.Start, im.TextPosition})
+        f.Text = "langer"
+        Assert.Equal({"123ablangercdef", "13"}, {tx.Text, CStr(im.TextPosition)})
+        ' Replacing text that overlaps the field's end keeps the field's first part.
+        tx.Select(9, 4)
+        tx.Selection.Text = "-"
+        Assert.Equal({"lang", "123ablang-ef"}, {f.Text, tx.Text})
+        ' Find selects the match; -1 leaves the selection; case matters only with MatchCase.
+        Dim main = tx.TextParts.GetMainText()
+        Assert.Equal(5, main.Find("LAN", 0, FindOptions.NoMessageBox))
+        Assert.Equal({5, 3}, {tx.Selection.Start, tx.Selection.Length})
+        Assert.Equal(-1, main.Find("LAN", 0, FindOptions.MatchCase))
+        Assert.Equal(-1, main.Find("lan", 6, FindOptions.MatchCase))
+        Assert.Equal({5, 3}, {tx.Selection.Start, tx.Selection.Length})
+        ' Removing a field takes its text along; Undo brings back the text before the last edit.
+        tx.ApplicationFields.Remove(f)
+        Assert.Equal("123ab-ef", tx.Text)
+        tx.Undo()
+        Assert.Equal("123ablangercdef", tx.Text)
+        tx.Redo()
+        Assert.Equal("123ab-ef", tx.Text)
+    End Sub
+
+    <Fact>
+    Public Sub PdfAndDocx_PagesImagesAndTheDrawingButton()
+        Dim png = Png64(40, 20)
+        Dim v = View("Eins[[image name=""A"" data=""" & png & """]][[pagebreak]]" & vbLf & "Zwei")
+        Dim pdf As Byte() = Nothing
+        v.textControl1.Save(pdf, BinaryStreamType.AdobePDF)
+        Dim doc = PdfSharp.Pdf.IO.PdfReader.Open(New MemoryStream(pdf), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
+        Assert.Equal(2, doc.PageCount)
+        ' The drawing button reads the image back from the .docx and puts the drawn one in its place.
+        Using form As New FormDocument()
+            Dim path = Tmp(".tx")
+            File.WriteAllText(path, "Eins[[image name=""A"" hscale=""50"" data=""" & png & """]]")
+            Assert.True(form.controlTextView.Document_LoadFromFile(path))
+            form.EnableDrawing = True
+            Dim button = Ui.All(form).OfType(Of ToolStrip).SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)).Single(Function(i) i.Name = "btnDrawing")
+            Dim seen As Bitmap = Nothing
+            Ui.Answer(Sub() button.PerformClick(),
+                      Sub(d)
+                          seen = DirectCast(DirectCast(d, FormDrawing).BackgroundImage, Bitmap)
+                          Ui.Click("S22251")(d)
+                      End Sub)
+            Assert.Equal(New Size(40, 20), seen.Size)
+            Dim im = form.controlTextView.textControl1.Images.Cast(Of TXTextControl.Image).Single()
+            Assert.Equal(50, im.HorizontalScaling)
+        End Using
+    End Sub
+
+End Class
