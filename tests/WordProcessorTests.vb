@@ -92,6 +92,18 @@ Public Class WordProcessorTests
         Dim cb = Fields(tx).Single()
         Assert.Equal("TXClasses.Components.FormatComponents.FormCheckBox", cb.TypeName)
         Assert.Equal("Haupt Text" & New FontInstaller().GetFontInfo().Label, tx.Text)
+        ' Images come from the file the dialog gives.
+        Dim bmp = Tmp(".bmp")
+        Call New Bitmap(30, 20).Save(bmp, Imaging.ImageFormat.Bmp)
+        Dim choose = Sub(f As Form)
+                         Ui.All(f).OfType(Of ComboBox).First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = bmp
+                         Ui.All(f).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = "Open").PerformClick()
+                     End Sub
+        Dim index = 1, folder = ""
+        Ui.Answer(Sub() Assert.True(v.Document_InsertImage(index, folder)), choose)
+        Assert.Equal(System.IO.Path.GetDirectoryName(bmp), folder)
+        Ui.Answer(Sub() Assert.True(v.Document_InsertImage()), choose)
+        Assert.Equal(2, tx.Images.Count)
         Assert.Equal(1, tx.Pages)
         Ui.Answer(Sub() v.Document_InsertManuellPagechange(), Ui.Press(DialogResult.OK))
         Assert.Equal(2, tx.Pages)
@@ -204,6 +216,16 @@ Public Class WordProcessorTests
         Assert.Equal(ViewMode.SimpleControl, tx.ViewMode)
         v.ViewMode = ControlTextView.ViewModeEnum.Word
         Assert.Equal(ViewMode.PageView, tx.ViewMode)
+        ' The print preview needs a printer; the font dialog's choice goes to the selection.
+        Assert.Equal({"Seitenansicht: Kein Drucker installiert: die Seitenansicht ist nicht möglich."}, Ui.Answer(Sub() v.Document_Seitenansicht()))
+        tx.SelectAll()
+        Ui.Answer(Sub() v.Document_FormatZeichen(),
+                  Sub(f)
+                      Dim sizes = Ui.All(f).OfType(Of ListBox).First(Function(l) l.Text = "10")
+                      sizes.SelectedIndex = sizes.Items.Cast(Of Object).Select(Function(o) o.ToString()).ToList().IndexOf("20")
+                      Ui.All(f).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = "OK").PerformClick()
+                  End Sub)
+        Assert.Equal(20, tx.Selection.FontSize)
         tx.EditMode = EditMode.Edit
         v.DisableEditing()
         Assert.Equal(EditMode.ReadAndSelect, tx.EditMode)
@@ -281,6 +303,20 @@ Public Class WordProcessorTests
         Assert.EndsWith("x x <X>", tx.Text)
         Assert.Equal(1, replace(New ReplaceTextParameters With {.findText = "<X>", .newText = "DUPLIKAT", .Type = ReplaceTextType.Duplikat, .duplikatPosition = DuplikatPosition.DuplikatText}))
         Assert.Equal("S176351", Fields(tx).Last().Name)
+        ' The rest on a second template: file image, duplex text, watermark, remark field, bitmap at 100 %.
+        Dim bmp = Tmp(".bmp")
+        Call New Bitmap(4, 4).Save(bmp, Imaging.ImageFormat.Bmp)
+        tx.Text = "<I>|<D>|<W>|<R>|<B>|<F>"
+        Assert.Equal(1, replace(New ReplaceTextParameters With {.findText = "<I>", .Type = ReplaceTextType.ImageFromFile, .FileName = bmp}))
+        Assert.Equal(1, replace(New ReplaceTextParameters With {.findText = "<D>", .newText = "Duplex", .Type = ReplaceTextType.Duplex}))
+        Assert.Equal(1, replace(New ReplaceTextParameters With {.findText = "<W>", .newText = "DUPLIKAT", .Type = ReplaceTextType.Duplikat}))
+        Assert.Equal(1, replace(New ReplaceTextParameters With {.findText = "<R>", .newText = "Hinweis", .Type = ReplaceTextType.Signature, .replaceFieldType = ReplaceFieldType.Bemerkung}))
+        Assert.Equal(1, replace(New ReplaceTextParameters With {.findText = "<B>", .Type = ReplaceTextType.Bitmap, .Bitmap = New Bitmap(4, 4)}))
+        ' A file whose extension is none of the (hidden) listed ones is not loaded and not counted.
+        Assert.Equal(0, replace(New ReplaceTextParameters With {.findText = "<F>", .newText = "", .Type = ReplaceTextType.File, .FileName = bmp}))
+        Assert.Equal("|Duplex||Hinweis||", tx.Text)
+        Assert.Equal({"S17455:Hinweis:0"}, Fields(tx).Select(Function(f) f.Name & ":" & f.Text & ":" & f.ID))
+        Assert.Equal({100, 100}, tx.Images.Cast(Of TXTextControl.Image).Select(Function(i) i.VerticalScaling))
     End Sub
 
     <Fact>

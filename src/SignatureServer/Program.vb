@@ -6,12 +6,12 @@ Namespace SignatureServer
 ''' </summary>
 Friend Module Program
     Sub Main(ByVal args As String())
-        Application.EnableVisualStyles()
-        Application.SetCompatibleTextRenderingDefault(False)
         If args.Length < 2 Then
             Console.WriteLine("Aufruf: SignatureServer.exe <info.ini> <Dokument> [Felder.xml]")
             Return
         End If
+        Application.EnableVisualStyles()
+        Application.SetCompatibleTextRenderingDefault(False)
 
         Dim info As String = File.ReadAllText(args(0))
         If args(1).EndsWith(".pdf", StringComparison.OrdinalIgnoreCase) Then

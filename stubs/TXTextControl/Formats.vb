@@ -415,8 +415,7 @@ Namespace TXTextControl
             s = Regex.Replace(s, "<p style=""page-break-before:always"">", ControlChars.FormFeed, RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "<br\s*/?>|</p>\s*(?=<p)", vbLf, RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "<[^>]*>", "")
-            s = WebUtility.HtmlDecode(s).Replace(vbLf & ControlChars.FormFeed, ControlChars.FormFeed)
-            Return s.Trim(ControlChars.Lf)
+            Return WebUtility.HtmlDecode(s)
         End Function
 
         Public Function Rtf(doc As Document) As String
@@ -506,7 +505,13 @@ Namespace TXTextControl
                             Select Case b.Kind
                                 Case BoxKind.Text
                                     If Not b.Fmt.BackColor.IsEmpty Then gfx.DrawRectangle(New XSolidBrush(XColor.FromArgb(b.Fmt.BackColor.ToArgb())), r)
-                                    gfx.DrawString(b.Text, New XFont(b.Fmt.FontName, b.Fmt.FontSize), New XSolidBrush(XColor.FromArgb(b.Fmt.ForeColor.ToArgb())), r.X, r.Y, XStringFormats.TopLeft)
+                                    ' The PDF font may be wider than the screen font the layout measured: squeeze the run into its place.
+                                    Dim font As New XFont(b.Fmt.FontName, b.Fmt.FontSize)
+                                    Dim w = gfx.MeasureString(b.Text, font).Width
+                                    Dim state = gfx.Save()
+                                    If w > r.Width AndAlso r.Width > 0 Then gfx.ScaleAtTransform(r.Width / w, 1, New XPoint(r.X, r.Y))
+                                    gfx.DrawString(b.Text, font, New XSolidBrush(XColor.FromArgb(b.Fmt.ForeColor.ToArgb())), r.X, r.Y, XStringFormats.TopLeft)
+                                    gfx.Restore(state)
                                 Case BoxKind.Picture
                                     Using ms As New MemoryStream(Png(b.Img))
                                         gfx.DrawImage(XImage.FromStream(ms), r)

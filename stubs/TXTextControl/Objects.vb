@@ -303,15 +303,15 @@ Namespace TXTextControl
             If Owner.Doc IsNot Nothing Then Owner.Doc.Changed()
         End Sub
 
-        Public ReadOnly Property Columns As TableColumnCollection
+        Public ReadOnly Property Columns As TableLineCollection
             Get
-                Return New TableColumnCollection(Me)
+                Return New TableLineCollection(Me, False)
             End Get
         End Property
 
-        Public ReadOnly Property Rows As TableRowCollection
+        Public ReadOnly Property Rows As TableLineCollection
             Get
-                Return New TableRowCollection(Me)
+                Return New TableLineCollection(Me, True)
             End Get
         End Property
 
@@ -417,71 +417,47 @@ Namespace TXTextControl
         End Function
     End Class
 
-    Public Class TableColumn
+    ''' <summary>The columns or the rows of a table; GetItem is the one with the current cell.</summary>
+    Public Class TableLineCollection
         Private ReadOnly mTable As Table
-        Friend Sub New(table As Table)
+        Private ReadOnly mRows As Boolean
+        Friend Sub New(table As Table, rows As Boolean)
             mTable = table
+            mRows = rows
         End Sub
+        Public Function GetItem() As TableLineCollection
+            Return Me
+        End Function
+        ''' <summary>Selects the current column or row.</summary>
         Public Sub [Select]()
-            mTable.SelectCells(0, mTable.CurCol, mTable.Grid.Count - 1, mTable.CurCol)
+            If mRows Then mTable.SelectCells(mTable.CurRow, 0, mTable.CurRow, mTable.ColumnCount - 1) Else mTable.SelectCells(0, mTable.CurCol, mTable.Grid.Count - 1, mTable.CurCol)
         End Sub
-    End Class
-
-    Public Class TableColumnCollection
-        Private ReadOnly mTable As Table
-        Friend Sub New(table As Table)
-            mTable = table
-        End Sub
-        Public Function GetItem() As TableColumn
-            Return New TableColumn(mTable)
-        End Function
-        Public Function Add(position As TableAddPosition) As Boolean
-            Dim at = If(position = TableAddPosition.Before, mTable.CurCol, mTable.CurCol + 1)
-            For Each row In mTable.Grid
-                row.Insert(Math.Min(at, row.Count), New TableCell(mTable))
-            Next
-            If position = TableAddPosition.Before Then mTable.CurCol += 1
-            mTable.Changed()
-            Return True
-        End Function
-        Public Function Remove() As Boolean
-            For Each row In mTable.Grid
-                If mTable.CurCol < row.Count Then row.RemoveAt(mTable.CurCol)
-            Next
-            mTable.Changed()
-            Return True
-        End Function
-    End Class
-
-    Public Class TableRow
-        Private ReadOnly mTable As Table
-        Friend Sub New(table As Table)
-            mTable = table
-        End Sub
-        Public Sub [Select]()
-            mTable.SelectCells(mTable.CurRow, 0, mTable.CurRow, mTable.ColumnCount - 1)
-        End Sub
-    End Class
-
-    Public Class TableRowCollection
-        Private ReadOnly mTable As Table
-        Friend Sub New(table As Table)
-            mTable = table
-        End Sub
-        Public Function GetItem() As TableRow
-            Return New TableRow(mTable)
-        End Function
-        Public Function Add(position As TableAddPosition, count As Integer) As Boolean
-            Dim at = If(position = TableAddPosition.Before, mTable.CurRow, mTable.CurRow + 1)
+        ''' <summary>Inserts count empty columns or rows before or after the current one.</summary>
+        Public Function Add(position As TableAddPosition, Optional count As Integer = 1) As Boolean
+            Dim t = mTable
+            Dim at = If(mRows, t.CurRow, t.CurCol) + If(position = TableAddPosition.Before, 0, 1)
             For i = 1 To count
-                mTable.Grid.Insert(at, mTable.NewRow(mTable.ColumnCount))
+                If mRows Then
+                    t.Grid.Insert(at, t.NewRow(t.ColumnCount))
+                Else
+                    For Each row In t.Grid
+                        row.Insert(Math.Min(at, row.Count), New TableCell(t))
+                    Next
+                End If
             Next
-            If position = TableAddPosition.Before Then mTable.CurRow += count
-            mTable.Changed()
+            If position = TableAddPosition.Before AndAlso mRows Then t.CurRow += count
+            If position = TableAddPosition.Before AndAlso Not mRows Then t.CurCol += count
+            t.Changed()
             Return True
         End Function
         Public Function Remove() As Boolean
-            mTable.Grid.RemoveAt(mTable.CurRow)
+            If mRows Then
+                mTable.Grid.RemoveAt(mTable.CurRow)
+            Else
+                For Each row In mTable.Grid
+                    If mTable.CurCol < row.Count Then row.RemoveAt(mTable.CurCol)
+                Next
+            End If
             mTable.Changed()
             Return True
         End Function
@@ -527,18 +503,12 @@ End Namespace
 
 Namespace TXTextControl.DocumentServer.Fields
 
-    ''' <summary>A form text field: a view on an ApplicationField of that type.</summary>
-    Public Class FormText
-        Public Const FieldTypeName As String = "TXClasses.Components.FormatComponents.FormTextField"
+    ''' <summary>A view on an ApplicationField.</summary>
+    Public MustInherit Class FormField
         Public ReadOnly Property ApplicationField As ApplicationField
-
-        Public Sub New()
-            ApplicationField = New ApplicationField(FieldTypeName)
-        End Sub
-        Public Sub New(field As ApplicationField)
+        Protected Sub New(field As ApplicationField)
             ApplicationField = field
         End Sub
-
         Public Property Name As String
             Get
                 Return ApplicationField.Name
@@ -555,6 +525,18 @@ Namespace TXTextControl.DocumentServer.Fields
                 ApplicationField.Text = value
             End Set
         End Property
+    End Class
+
+    ''' <summary>A form text field.</summary>
+    Public Class FormText
+        Inherits FormField
+        Public Const FieldTypeName As String = "TXClasses.Components.FormatComponents.FormTextField"
+        Public Sub New()
+            MyBase.New(New ApplicationField(FieldTypeName))
+        End Sub
+        Public Sub New(field As ApplicationField)
+            MyBase.New(field)
+        End Sub
         Public Property ID As Integer
             Get
                 Return ApplicationField.ID
@@ -581,34 +563,16 @@ Namespace TXTextControl.DocumentServer.Fields
         End Property
     End Class
 
-    ''' <summary>A form checkbox: a view on an ApplicationField of that type.</summary>
+    ''' <summary>A form checkbox.</summary>
     Public Class FormCheckBox
+        Inherits FormField
         Public Const FieldTypeName As String = "TXClasses.Components.FormatComponents.FormCheckBox"
-        Public ReadOnly Property ApplicationField As ApplicationField
-
         Public Sub New()
-            ApplicationField = New ApplicationField(FieldTypeName)
+            MyBase.New(New ApplicationField(FieldTypeName))
         End Sub
         Public Sub New(field As ApplicationField)
-            ApplicationField = field
+            MyBase.New(field)
         End Sub
-
-        Public Property Name As String
-            Get
-                Return ApplicationField.Name
-            End Get
-            Set(value As String)
-                ApplicationField.Name = value
-            End Set
-        End Property
-        Public Property Text As String
-            Get
-                Return ApplicationField.Text
-            End Get
-            Set(value As String)
-                ApplicationField.Text = value
-            End Set
-        End Property
         Public Property Checked As Boolean
             Get
                 Return ApplicationField.Checked

@@ -263,7 +263,12 @@ Namespace TXTextControl
             End Using
         End Function
 
+        ''' <summary>Shows the pages in the WinForms print preview (which needs an installed printer).</summary>
         Public Sub PrintPreview(printDocument As PrintDocument)
+            If PrinterSettings.InstalledPrinters.Count = 0 Then
+                MessageBox.Show("Kein Drucker installiert: die Seitenansicht ist nicht möglich.", "Seitenansicht")
+                Return
+            End If
             Dim page = 0
             AddHandler printDocument.BeginPrint, Sub() page = 0
             AddHandler printDocument.PrintPage,
