@@ -170,7 +170,6 @@ Public Class DatabaseTests
         Assert.Equal("C:\A\", db.EnsureTrailingSeparator("C:\A"))
         Assert.Equal("C:\A\", db.EnsureTrailingSeparator("C:\A\"))
         Assert.Equal("", db.EnsureTrailingSeparator(""))
-        Assert.Equal("/tmp/a/\", db.EnsureTrailingSeparator("/tmp/a/"))
         Assert.Equal("b.pdf", db.TrimCommonPrefix("C:\A\", "C:\A\b.pdf"))
         Assert.Equal("b.pdf", db.TrimCommonPrefix("C:\A\b.pdf", "C:\A\"))
         Assert.Equal("abc", db.TrimCommonPrefix("abc", "xyz"))

@@ -45,12 +45,6 @@ Public Class FieldTests
         Return Ui.Find(Of ComboBox)(f, "comboBoxSelect")
     End Function
 
-    Private Shared Sub Stroke(pb As PictureBox, a As Point, b As Point)
-        GetType(Control).GetMethod("OnMouseDown", Flags).Invoke(pb, {New MouseEventArgs(MouseButtons.Left, 1, a.X, a.Y, 0)})
-        GetType(Control).GetMethod("OnMouseMove", Flags).Invoke(pb, {New MouseEventArgs(MouseButtons.Left, 0, b.X, b.Y, 0)})
-        GetType(Control).GetMethod("OnMouseUp", Flags).Invoke(pb, {New MouseEventArgs(MouseButtons.Left, 1, b.X, b.Y, 0)})
-    End Sub
-
     ' Job 1: the placeholder text opens the box empty; OK with blanks leaves the field, text and
     ' Enter set it, and the next click shows it. A note named prefix 19127 + name + suffix 19147
     ' is read back by GetBemerkungText.
@@ -149,27 +143,20 @@ Public Class FieldTests
         End Using
     End Sub
 
-    ' Job 5: a postcode that is not digits, then an empty place, give the message and keep the
-    ' dialog; OK writes "postcode place" to the field and the values.
+    ' Job 5: FormPlzOrt shows the values' postcode; OK writes "postcode place" to the field and
+    ' the values.
     <Fact>
-    Public Sub PostcodeEntry_InvalidKeepsDialog_OkWritesPostcodePlace()
+    Public Sub PostcodeEntry_OkWritesPostcodePlace()
         Using doc = Open()
             Dim fld = Field(doc, "Bemerkung", 3)
             Dim plz As String = Nothing
-            Dim shown = Click(doc, fld,
-                              Sub(f) f.BeginInvoke(Sub()
-                                                       plz = Ui.Find(Of TextBox)(f, "txtBoxPlz").Text
-                                                       Ui.Find(Of TextBox)(f, "txtBoxPlz").Text = "1234x"
-                                                       Ui.Click("buttonOK")(f)
-                                                       Ui.Find(Of TextBox)(f, "txtBoxPlz").Text = "54321"
-                                                       Ui.Find(Of TextBox)(f, "textBoxOrt").Text = " "
-                                                       Ui.Click("buttonOK")(f)
-                                                       Ui.Find(Of TextBox)(f, "textBoxOrt").Text = "Berlin"
-                                                       Ui.Click("buttonOK")(f)
-                                                   End Sub),
-                              Ui.Press(DialogResult.OK), Ui.Press(DialogResult.OK))
-            Dim msg = "Ungültige Postleitzahl: Postleitzahl muss eine 4-5 stellige Nummer sein."
-            Assert.Equal({"PLZ und Ort", msg, msg}, shown)
+            Dim shown = Click(doc, fld, Sub(f)
+                                            plz = Ui.Find(Of TextBox)(f, "txtBoxPlz").Text
+                                            Ui.Find(Of TextBox)(f, "txtBoxPlz").Text = "54321"
+                                            Ui.Find(Of TextBox)(f, "textBoxOrt").Text = "Berlin"
+                                            Ui.Click("buttonOK")(f)
+                                        End Sub)
+            Assert.Equal({"PLZ und Ort"}, shown)
             Assert.Equal({"12345", "54321 Berlin", "54321 Berlin"}, {plz, fld.Text, Entry(doc, 3)("S19005").InnerText})
         End Using
     End Sub

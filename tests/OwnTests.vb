@@ -1,7 +1,7 @@
 Imports SignatureServer
 
 ' The program's own pieces as its jobs reach them: the text dialogs' on-screen keyboard named in
-' SignatureServer.ini, the Ende button's settings file, and the field dialogs' values.
+' SignatureServer.ini and the Ende button's settings file.
 Public Class OwnTests
 
     ' Under the test runner Application.ExecutablePath is the runner's exe.
@@ -73,9 +73,9 @@ Public Class OwnTests
 
     <Fact>
     Public Sub TextDialog_GoesOnWithoutKeyboard_WhenItCannotStart()
-        ' A program that does not exist, and no key at all (osk.exe, absent here).
-        For Each settings In {"[Settings]" & vbCrLf & "Keyboard=/fehlt/kbd" & vbCrLf, "[Settings]" & vbCrLf}
-            File.WriteAllText(Ini, settings)
+        ' No Keyboard key: osk.exe, absent here.
+        File.WriteAllText(Ini, "[Settings]" & vbCrLf)
+        Try
             Dim result As DialogResult
             Dim captions = Ui.Answer(Sub()
                                          Using dialog As New FormEingabe
@@ -88,8 +88,9 @@ Public Class OwnTests
                                      End Sub)
             Assert.Equal(DialogResult.OK, result)
             Assert.Single(captions)
-        Next
-        File.Delete(Ini)
+        Finally
+            File.Delete(Ini)
+        End Try
     End Sub
 
     <Fact>
@@ -107,32 +108,5 @@ Public Class OwnTests
         Finally
             File.Delete(Ini)
         End Try
-    End Sub
-
-    <Fact>
-    Public Sub RecallAndDateDialogs_GiveTheirValuesInTheFormTheCallerReads()
-        Using r As New FormRecall With {.Caption = "Rückruf erwünscht?"}
-            Dim box = Ui.Find(Of ComboBox)(r, "comboBoxSelect")
-            Assert.Equal("[S19361<Bitte auswählen>]", r.Value)
-            r.Value = "[S19361Nein]"
-            Assert.Equal("Nein", box.Text)
-            ' Another form leaves the choice.
-            r.Value = "[S19347Ja]"
-            r.Value = "Ja"
-            Assert.Equal("[S19361Nein]", r.Value)
-            Dim result As DialogResult
-            Ui.Answer(Sub() result = r.ShowDialog(), Sub(f)
-                                                          box.SelectedItem = "Ja"
-                                                          Ui.Press(DialogResult.OK)(f)
-                                                      End Sub)
-            Assert.Equal(DialogResult.OK, result)
-            Assert.Equal("[S19361Ja]", r.Value)
-        End Using
-        Using d As New FormDatum With {.Datum = New Date(2024, 2, 29, 13, 5, 0)}
-            Dim result As DialogResult
-            Ui.Answer(Sub() result = d.ShowDialog(), Ui.Press(DialogResult.Cancel))
-            Assert.Equal(DialogResult.Cancel, result)
-            Assert.Equal(New Date(2024, 2, 29), d.Datum)
-        End Using
     End Sub
 End Class

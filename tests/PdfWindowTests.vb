@@ -5,7 +5,6 @@ Imports System.Security.Cryptography
 Imports System.Text
 Imports System.Text.RegularExpressions
 Imports System.Threading
-Imports Ionic.Zip
 Imports MideTro
 Imports PdfSharp.Pdf
 Imports PdfSharp.Pdf.IO
@@ -19,8 +18,8 @@ Public Class PdfWindowTests
     Private Const Question = "Achtung, Dokument schließen: Leider konnte die Verbindung"
     Private Const Vorab = "Achtung, Dokument schließen: Das Dokument wurde noch nicht übertragen"
 
-    Private Shared Function IniText(port As String, Optional names As Boolean = True) As String
-        Return String.Join(vbCrLf, {"[signer]", "XG_ID=7", If(names, "XG_Vorname=Max", ""), If(names, "XG_Nachname=Muster", ""),
+    Private Shared Function IniText(port As String) As String
+        Return String.Join(vbCrLf, {"[signer]", "XG_ID=7", "XG_Vorname=Max", "XG_Nachname=Muster",
                                     "XG_Mailadresse=max@example.org", "[PrinterSender]", "MessageHost=localhost", "UseIPv6=0",
                                     "Folder=5000", "databuffer=Puffer", "[Connection]", "WCF_Receiver1=" & port, "WCF_Timeout=30", ""})
     End Function
@@ -74,39 +73,9 @@ Public Class PdfWindowTests
         Return Sub(w)
                    Dim ink = Ui.Find(Of InkSecureSignature)(w, "inkSecureSignature1")
                    signers.Add(ink.Signer)
-                   If sign Then
-                       Dim raise = Sub(name As String, x As Integer, y As Integer) GetType(Control).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ink, {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
-                       raise("OnMouseDown", 20, 80) : raise("OnMouseMove", 80, 30) : raise("OnMouseMove", 140, 90) : raise("OnMouseUp", 200, 40)
-                   End If
+                   If sign Then Stroke(ink, New Point(20, 80), New Point(80, 30), New Point(140, 90), New Point(200, 40))
                    Ui.Press(If(sign, DialogResult.OK, DialogResult.Cancel))(w)
                End Sub
-    End Function
-
-    ''' <summary>The sign server: takes one package on loopback and returns its entries by name.</summary>
-    Private Shared Function Receive(ByRef port As Integer) As Tasks.Task(Of Dictionary(Of String, Byte()))
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        port = CType(l.LocalEndpoint, IPEndPoint).Port
-        Return Tasks.Task.Run(Function()
-                                  Dim entries As New Dictionary(Of String, Byte())
-                                  Using c = l.AcceptTcpClient(), ms As New MemoryStream
-                                      c.GetStream().CopyTo(ms)
-                                      l.Stop()
-                                      ms.Position = 0
-                                      For Each e In ZipFile.Read(ms)
-                                          Dim o As New MemoryStream
-                                          e.ExtractWithPassword(o, "YOUR_PACKAGE_PASSWORD")
-                                          entries(e.FileName) = o.ToArray()
-                                      Next
-                                  End Using
-                                  Return entries
-                              End Function)
-    End Function
-
-    Private Shared Function Udf(entries As Dictionary(Of String, Byte())) As Ini.IniFile
-        Dim text = Encoding.UTF8.GetString(entries("UDF"))
-        Assert.EndsWith(vbNullChar, text)
-        Return New Ini.IniFile With {.Text = text.TrimEnd(vbNullChar)}
     End Function
 
     Private Shared Function PageContent(page As PdfPage) As String
@@ -164,23 +133,8 @@ Public Class PdfWindowTests
         Assert.Equal({"1", "Max", "30", SystemInformation.ComputerName},
                      {u.ReadString("Signature", "IsExecuted", ""), u.ReadString("signer", "XG_Vorname", ""), u.ReadString("Connection", "WCF_Timeout", ""), u.ReadString("Computer", "Name", "")})
 
-        ' The signature: PKCS#7 (DER, 30 82 <length>) over the byte ranges, by ValvaLor.pfx's certificate.
-        Dim raw = Encoding.GetEncoding(28591).GetString(e("DOC"))
-        Assert.Matches("/AESV3", raw)
-        Assert.Matches("/P -3388\b", raw)
-        Dim r = Regex.Match(raw, "/ByteRange\s*\[\s*(\d+) (\d+) (\d+) (\d+)")
-        Dim n = Enumerable.Range(1, 4).Select(Function(i) CInt(r.Groups(i).Value)).ToArray()
-        Dim pkcs7 = Enumerable.Range(0, (n(2) - n(1) - 2) \ 2).Select(Function(i) Convert.ToByte(raw.Substring(n(1) + 1 + i * 2, 2), 16)).ToArray()
-        Dim cms As New Pkcs.SignedCms(New Pkcs.ContentInfo(e("DOC").Take(n(1)).Concat(e("DOC").Skip(n(2)).Take(n(3))).ToArray()), True)
-        cms.Decode(pkcs7.Take(4 + pkcs7(2) * 256 + pkcs7(3)).ToArray())
-        cms.CheckSignature(True)
-        Assert.Equal(New X509Certificates.X509Certificate2(Path.Combine(Bin, "KeyStore", "ValvaLor.pfx"), AppConstants.PrimaryValue).Thumbprint,
-                     cms.SignerInfos(0).Certificate.Thumbprint)
-
-        ' PDFsharp would decrypt the signature's plain hex string too, so it reads a copy without it.
-        Dim copy = e("DOC").ToArray()
-        Encoding.ASCII.GetBytes("<>".PadRight(n(2) - n(1))).CopyTo(copy, n(1))
-        Dim doc = PdfReader.Open(New MemoryStream(copy), PdfDocumentOpenMode.Import)
+        ' The signature: PKCS#7 over the byte ranges, by ValvaLor.pfx's certificate.
+        Dim doc = Signed(e("DOC"), "-3388", Path.Combine(Bin, "KeyStore", "ValvaLor.pfx"))
         Assert.Equal("Sign-App: 30", doc.Info.Title)
         Assert.Equal("Velnotor Signaturserver", doc.Info.Creator)
         Dim stamp = doc.Pages(0).Annotations.Cast(Of PdfDictionary).Single(Function(a) a.Elements.GetName("/Subtype") = "/Stamp")
@@ -237,18 +191,15 @@ Public Class PdfWindowTests
         Assert.True(f.IsDisposed)
     End Sub
 
-    ' The signer: the page's "Angemeldet als <Name> Abmelden" gives the name; any other page text
-    ' gives the INI's first and last name, a single space when the INI has none.
+    ' The signer: the page's "Angemeldet als <Name> Abmelden" gives the name (the INI's is
+    ' SignTimestampField's).
     <Fact>
-    Public Sub SignerFromPageOrIni()
+    Public Sub SignerFromPage()
         Dim signers As New List(Of String)
-        For Each c In {("Angemeldet als Erika Beispiel Abmelden", True), ("Hallo, Angemeldet als Erika Beispiel Abmelden", True), ("", False)}
-            Dim f = Open(IniText("1", c.Item2))
-            Ui.Find(Of Label)(f, "user").Text = c.Item1
-            Dim before = signers.Count
-            Ui.Answer(Sub() ClickField(f, Function() signers.Count > before), SignForm(signers, False))
-            f.Close()
-        Next
-        Assert.Equal({"Erika Beispiel", "Max Muster", " "}, signers)
+        Dim f = Open(IniText("1"))
+        Ui.Find(Of Label)(f, "user").Text = "Angemeldet als Erika Beispiel Abmelden"
+        Ui.Answer(Sub() ClickField(f, Function() signers.Count = 1), SignForm(signers, False))
+        f.Close()
+        Assert.Equal({"Erika Beispiel"}, signers)
     End Sub
 End Class

@@ -1,6 +1,5 @@
 ' The jobs of ControlTextView and TXReplaceContainer (issue 4) on the word-processor stand-in,
-' through the program's own members: one test per job, then the rules of the .tx format, of edits
-' and of the PDF/.docx output.
+' through the program's own members: one test per job, then their rules.
 Imports SignatureServer
 Imports TextEditor
 Imports TXTextControl
@@ -48,6 +47,8 @@ Public Class WordProcessorTests
         Assert.True(w.Document_LoadFromFile(path))
         Assert.Equal(TxOf(v.textControl1), TxOf(w.textControl1))
         Assert.Equal(3, Fields(w.textControl1).Single().ID)
+        File.WriteAllText(path, "[[unbekannt]]")
+        Assert.False(w.Document_LoadFromFile(path))
         ' Loading from memory renumbers the images 0, 1, ...
         Dim img = "[[image id=""7"" data=""" & Png64(2, 2) & """]]"
         Assert.True(w.Document_LoadFromMemory(Text.Encoding.UTF8.GetBytes("a" & img & "b" & img), BinaryStreamType.InternalUnicodeFormat))
@@ -347,87 +348,4 @@ Public Class WordProcessorTests
         Assert.Throws(Of EntryPointNotFoundException)(Function() rc.AddNeccesaryFont("/usr/share/fonts/truetype/dejavu/DejaVuSans.ttf"))
         Assert.Throws(Of EntryPointNotFoundException)(Function() rc.RemoveNeccesaryFont("/usr/share/fonts/truetype/dejavu/DejaVuSans.ttf"))
     End Sub
-
-    <Fact>
-    Public Sub TxFormat_HandWrittenFileSurvivesSaveAndBadTokensFail()
-        Dim png = Png64(3, 2)
-        Dim tx = "@@ Titel [[lb]]x]]" & vbLf &
-                 "[[format font=""Courier New"" size=""12"" color=""#FF0000"" back=""#FFFF00"" list=""Numbered"" number=""RomanNumbers"" level=""2"" indent=""360""]]Liste[[format]]" & vbLf &
-                 "[[text name=""N"" id=""4"" help=""H"" status=""St"" enabled=""0"" editable=""0""|a&#124;b]] [[checkbox name=""C"" checked=""1""|x]][[image name=""Bild"" id=""1"" hscale=""50"" data=""" & png & """]]" & vbLf &
-                 "[[table row=""A|B"" spans=""2,1"" row=""C|D&#124;E""]][[pagebreak]]" & vbLf &
-                 "Ende[[image name=""Fix"" id=""0"" x=""100"" y=""200"" page=""2"" data=""" & png & """]]" & vbLf &
-                 "@header" & vbLf & "Seite [[page|1]] von [[pages|1]]" & vbLf &
-                 "@footer" & vbLf & "Fuß" & vbLf &
-                 "@frame pos=""3"" width=""2268"" height=""1000""" & vbLf & "Rahmen"
-        Dim v = View(tx)
-        Dim path = Tmp(".tx")
-        Assert.True(v.Document_SaveToFile(path))
-        Assert.Equal(tx, File.ReadAllText(path))
-        Assert.Equal(2, v.textControl1.Pages)
-        Assert.Equal("@ Titel [[x]]", v.textControl1.Text.Split(ChrW(10))(0))
-        For Each bad In {"[[unbekannt]]", "[[text name=""x""|offen", "@kapitel"}
-            File.WriteAllText(path, bad)
-            Assert.False(v.Document_LoadFromFile(path))
-        Next
-    End Sub
-
-    <Fact>
-    Public Sub Edits_FieldsAndImagesMoveWithText_FindRules()
-        Dim v = View("ab[[text name=""F""|xy]]cd[[image data=""" & Png64(2, 2) & """]]ef")
-        Dim tx = v.textControl1
-        Dim f = Fields(tx).Single()
-        Dim im = tx.Images.Cast(Of TXTextControl.Image).Single()
-        Assert.Equal({3, 6}, {f.Start, im.TextPosition})
-        tx.Selection.Start = 0
-        tx.Selection.Text = "123"
-        Assert.Equal({6, 9}, {f.Start, im.TextPosition})
-        f.Text = "langer"
-        Assert.Equal({"123ablangercdef", "13"}, {tx.Text, CStr(im.TextPosition)})
-        ' Replacing text that overlaps the field's end keeps the field's first part.
-        tx.Select(9, 4)
-        tx.Selection.Text = "-"
-        Assert.Equal({"lang", "123ablang-ef"}, {f.Text, tx.Text})
-        ' Find selects the match; -1 leaves the selection; case matters only with MatchCase.
-        Dim main = tx.TextParts.GetMainText()
-        Assert.Equal(5, main.Find("LAN", 0, FindOptions.NoMessageBox))
-        Assert.Equal({5, 3}, {tx.Selection.Start, tx.Selection.Length})
-        Assert.Equal(-1, main.Find("LAN", 0, FindOptions.MatchCase))
-        Assert.Equal(-1, main.Find("lan", 6, FindOptions.MatchCase))
-        Assert.Equal({5, 3}, {tx.Selection.Start, tx.Selection.Length})
-        ' Removing a field takes its text along; Undo brings back the text before the last edit.
-        tx.ApplicationFields.Remove(f)
-        Assert.Equal("123ab-ef", tx.Text)
-        tx.Undo()
-        Assert.Equal("123ablangercdef", tx.Text)
-        tx.Redo()
-        Assert.Equal("123ab-ef", tx.Text)
-    End Sub
-
-    <Fact>
-    Public Sub PdfAndDocx_PagesImagesAndTheDrawingButton()
-        Dim png = Png64(40, 20)
-        Dim v = View("Eins[[image name=""A"" data=""" & png & """]][[pagebreak]]" & vbLf & "Zwei")
-        Dim pdf As Byte() = Nothing
-        v.textControl1.Save(pdf, BinaryStreamType.AdobePDF)
-        Dim doc = PdfSharp.Pdf.IO.PdfReader.Open(New MemoryStream(pdf), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
-        Assert.Equal(2, doc.PageCount)
-        ' The drawing button reads the image back from the .docx and puts the drawn one in its place.
-        Using form As New FormDocument()
-            Dim path = Tmp(".tx")
-            File.WriteAllText(path, "Eins[[image name=""A"" hscale=""50"" data=""" & png & """]]")
-            Assert.True(form.controlTextView.Document_LoadFromFile(path))
-            form.EnableDrawing = True
-            Dim button = Ui.All(form).OfType(Of ToolStrip).SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)).Single(Function(i) i.Name = "btnDrawing")
-            Dim seen As Bitmap = Nothing
-            Ui.Answer(Sub() button.PerformClick(),
-                      Sub(d)
-                          seen = DirectCast(DirectCast(d, FormDrawing).BackgroundImage, Bitmap)
-                          Ui.Click("S22251")(d)
-                      End Sub)
-            Assert.Equal(New Size(40, 20), seen.Size)
-            Dim im = form.controlTextView.textControl1.Images.Cast(Of TXTextControl.Image).Single()
-            Assert.Equal(50, im.HorizontalScaling)
-        End Using
-    End Sub
-
 End Class

@@ -530,7 +530,7 @@ Namespace TXTextControl.DocumentServer.Fields
     ''' <summary>A form text field.</summary>
     Public Class FormText
         Inherits FormField
-        Public Const FieldTypeName As String = "TXClasses.Components.FormatComponents.FormTextField"
+        Friend Const FieldTypeName As String = "TXClasses.Components.FormatComponents.FormTextField"
         Public Sub New()
             MyBase.New(New ApplicationField(FieldTypeName))
         End Sub
@@ -566,7 +566,7 @@ Namespace TXTextControl.DocumentServer.Fields
     ''' <summary>A form checkbox.</summary>
     Public Class FormCheckBox
         Inherits FormField
-        Public Const FieldTypeName As String = "TXClasses.Components.FormatComponents.FormCheckBox"
+        Friend Const FieldTypeName As String = "TXClasses.Components.FormatComponents.FormCheckBox"
         Public Sub New()
             MyBase.New(New ApplicationField(FieldTypeName))
         End Sub

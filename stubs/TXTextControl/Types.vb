@@ -51,7 +51,6 @@ Namespace TXTextControl
     End Enum
 
     Public Enum ImageSaveMode
-        SaveAsFileReference
         SaveAsData
     End Enum
 
@@ -109,17 +108,14 @@ Namespace TXTextControl
 
     Public Enum ZOrder
         BringToFront
-        SendToBack
     End Enum
 
     Public Enum AppendSettings
-        None
         NoNewParagraphNoInheritLayout
     End Enum
 
     <Flags>
     Public Enum DocumentAccessPermissions
-        AllowAll = 0
         AllowExtractContents = 1
         AllowLowLevelPrinting = 2
     End Enum
