@@ -8,7 +8,6 @@ Public Class FormUmbruch
         ' Der Seitenumbruch wird an der Eingabeposition eingefügt und ersetzt keinen markierten Text.
         tx.Selection.Length = 0
         tx.Selection.Text = ControlChars.FormFeed
-        Me.Close()
     End Sub
 
 End Class
