@@ -15,7 +15,7 @@ Friend Class CertificateGenerator
 	''' Self-signed version 1 certificate: the issuer and subject are the same name, it is signed
 	''' with its own private key, and it is valid until DateTime.MaxValue.
 	''' </summary>
-	Public Sub CreateSelfSignedPfx(ByVal action$)
+	Public Function CreateSelfSignedPfx(ByVal action$) As Byte()
 
 		Dim random = New SecureRandom
 		Dim notBefore As DateTime = DateTime.Today
@@ -58,17 +58,17 @@ Friend Class CertificateGenerator
 		Dim s As System.IO.Stream = New System.IO.MemoryStream
 		' action is the PKCS#12 password for the key store.
 		store.Save(s, action.ToCharArray, random)
-
-	End Sub
+		Return CType(s, System.IO.MemoryStream).ToArray
+	End Function
 
 	''' <summary>
 	''' Issues a one-year version 3 end-entity certificate for a new 2048-bit key, signed with
 	''' cakey.
 	''' </summary>
-	Public Sub CreateSignedPfx(
+	Public Function CreateSignedPfx(
 			ByVal cacert As Org.BouncyCastle.X509.X509Certificate,
 			ByVal cakey As Org.BouncyCastle.Crypto.AsymmetricKeyParameter,
-			action$)
+			action$) As Byte()
 		Const RSA_KEY_BIT_LENGTH As Int32 = 2048
 		Const RSA_CERT_MASTER_NAME As String = "SignatureServer"
 
@@ -106,7 +106,8 @@ Friend Class CertificateGenerator
 			New X509CertificateEntry(cert)})
 		Dim stream As System.IO.Stream = New System.IO.MemoryStream()
 		store.Save(stream, action.ToCharArray(), random)
-	End Sub
+		Return CType(stream, System.IO.MemoryStream).ToArray()
+	End Function
 	''' <summary>
 	''' Наименование Alg[].Name
 	''' </summary>

@@ -231,9 +231,12 @@ Public Class FieldTests
                                                                                Stroke(CType(f, FormDrawing).pictureBox1, a, b)
                                                                                Ui.Click("S22251")(f)
                                                                            End Sub)
+            Dim start = Field(doc, "Bemerkung", 7).Start
             Assert.Equal({"Skizze"}, Click(doc, Field(doc, "Bemerkung", 7), draw(New Point(20, 20), New Point(200, 20))))
             Assert.Equal({"", "S19032"}, {Field(doc, "Bemerkung", 7).Text, Entry(doc, 7).GetAttribute("S19047")})
             Dim img = tx.Images.Cast(Of TXTextControl.Image).Single(Function(i) i.ID = 7)
+            ' At the field's place: Start counts from 1, a text position from 0.
+            Assert.Equal(start - 1, img.TextPosition)
 
             Dim background As Bitmap = Nothing
             Ui.Answer(Sub() Press(tx, New Rectangle(img.Location, New Size(300, 300))),

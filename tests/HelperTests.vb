@@ -204,7 +204,15 @@ Public Class HelperTests
     <Fact>
     Public Sub CertificateGenerator_SelfSignedAndSignedPfx()
         Dim gen As New CertificateGenerator()
-        gen.CreateSelfSignedPfx("")
+        Dim open = Function(pfx As Byte(), password As String) New Org.BouncyCastle.Pkcs.Pkcs12Store(New MemoryStream(pfx), password.ToCharArray())
+        Dim keyAlias = Function(s As Org.BouncyCastle.Pkcs.Pkcs12Store) s.Aliases.Cast(Of String).Single(Function(a) s.IsKeyEntry(a))
+        Dim selfSigned = gen.CreateSelfSignedPfx("kennwort")
+        Assert.Throws(Of IOException)(Function() open(selfSigned, "falsch"))
+        Dim store = open(selfSigned, "kennwort")
+        Dim cert = store.GetCertificate(keyAlias(store)).Certificate
+        Assert.Equal({"CN=The Bishop of Much Marcle", "CN=The Bishop of Much Marcle"}, {cert.SubjectDN.ToString(), cert.IssuerDN.ToString()})
+        Assert.True(store.GetKey(keyAlias(store)).Key.IsPrivate)
+        cert.Verify(cert.GetPublicKey())
         ' a CA certificate and key made with the self-signed job's steps
         Dim keys As New RsaKeyPairGenerator()
         keys.Init(New KeyGenerationParameters(New SecureRandom(), 2048))
@@ -217,7 +225,11 @@ Public Class HelperTests
         caGen.SetNotAfter(DateTime.Today.AddYears(2))
         caGen.SetPublicKey(ca.Public)
         caGen.SetSignatureAlgorithm("SHA256WithRSA")
-        gen.CreateSignedPfx(caGen.Generate(ca.Private), ca.Private, "geheim")
+        store = open(gen.CreateSignedPfx(caGen.Generate(ca.Private), ca.Private, "geheim"), "geheim")
+        cert = store.GetCertificate(keyAlias(store)).Certificate
+        Assert.Equal({"CN=SignatureServer", "CN=Test-CA"}, {cert.SubjectDN.ToString(), cert.IssuerDN.ToString()})
+        Assert.True(store.GetKey(keyAlias(store)).Key.IsPrivate)
+        cert.Verify(ca.Public)
     End Sub
 
     <Fact>

@@ -1250,7 +1250,7 @@ Public Class ControlTextView
 
                     ' The field text is emptied first, and then the drawing is inserted as a
                     ' character at the field's start in the main text.
-                    Dim InsertPos As Integer = formField.Start
+                    Dim InsertPos As Integer = formField.Start - 1
 
                     Dim tpMain As TXTextControl.MainText = textControl1.TextParts.GetMainText()
                     tpMain.Images.Add(ima, InsertPos)
