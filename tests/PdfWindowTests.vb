@@ -51,9 +51,9 @@ Public Class PdfWindowTests
     End Function
 
     ''' <summary>Shows the window as Program does (Application.Run's context) until its page lists the field.</summary>
-    Private Shared Function Open(ini As String) As FormDocumentPDF
+    Private Shared Function Open(ini As String, Optional pdf As Byte() = Nothing) As FormDocumentPDF
         SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
-        Dim f As New FormDocumentPDF With {.infoData = ini, .documentData = File.ReadAllBytes(Path.Combine(Repo, "example", "timestamp.pdf")),
+        Dim f As New FormDocumentPDF With {.infoData = ini, .documentData = If(pdf, File.ReadAllBytes(Path.Combine(Repo, "example", "timestamp.pdf"))),
                                            .RootFolder = Path.Combine(Repo, "src"), .StartSite = Path.Combine(Repo, "src", "Web", "viewer.html")}
         ' The window looks for its certificate beside the running exe, here the test runner.
         GetType(FormDocumentPDF).GetField("licFileName", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(f, Path.Combine(Bin, "KeyStore", "ValvaLor.pfx"))
@@ -92,22 +92,29 @@ Public Class PdfWindowTests
     End Sub
 
     ' Job 2: a click on the field opens FormSign once with the INI's signer; Abbrechen leaves the
-    ' field, a signature is drawn over the field's top edge, the field annotation goes and the
-    ' viewer is reloaded with the stamped PDF.
+    ' field, a signature is drawn over the field's top edge, the field annotation goes (the page's
+    ' next annotation stays), the click is remembered and the viewer is reloaded with the stamped PDF.
     <Fact>
     Public Sub SignTimestampField()
-        Dim f = Open(IniText("1"))
+        Dim doc = PdfReader.Open(Path.Combine(Repo, "example", "timestamp.pdf"), PdfDocumentOpenMode.Modify)
+        doc.Pages(0).Annotations.Add(New PdfSharp.Pdf.Annotations.PdfTextAnnotation With {.Rectangle = New PdfRectangle(New PdfSharp.Drawing.XRect(400, 600, 20, 20))})
+        Dim pdf As New MemoryStream
+        doc.Save(pdf)
+        Dim f = Open(IniText("1"), pdf.ToArray())
+        Dim lastClick = Function() GetType(FormDocumentPDF).GetField("oldJObject", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
         Dim signers As New List(Of String)
         Assert.Single(Ui.Answer(Sub() ClickField(f, Function() signers.Count = 1), SignForm(signers, False)))
         Assert.NotNull(Field(f))
+        Dim cancelled = lastClick()
         Assert.Single(Ui.Answer(Sub() ClickField(f, Function() Field(f) Is Nothing), SignForm(signers, True)))
         Assert.Null(Field(f))
         Assert.Equal({"Max Muster", "Max Muster"}, signers)
+        Assert.NotSame(cancelled, lastClick())
 
         Dim data As Byte() = Nothing
         Assert.True(f.SaveDocument(data))
         Dim page = PdfReader.Open(New MemoryStream(data), PdfDocumentOpenMode.Import).Pages(0)
-        Assert.Equal(0, page.Annotations.Count)
+        Assert.Equal("/Text", page.Annotations.Cast(Of PdfDictionary).Single().Elements.GetName("/Subtype"))
         ' Field [72 120 300 180]: the image is as wide as the field, at its left edge, its middle on y = 180.
         Dim m = Regex.Match(PageContent(page), "228 0 0 ([\d.]+) 72 ([\d.]+) cm /I\d+ Do")
         Assert.True(m.Success)
@@ -166,13 +173,13 @@ Public Class PdfWindowTests
                      {u.ReadString("Signature", "IsExecuted", ""), u.ReadString("Signature", "XG_Daten", ""), u.ReadString("signer", "XG_Mailadresse", "")})
     End Sub
 
-    ' No port: "Signieren" asks whether to close anyway (Yes runs the step again, No closes). A
-    ' send error shows its message and "Sende-Fehler", then the same question. A non-numeric port
-    ' gives its message in both steps; "Abschließen" then keeps the window.
+    ' No port: "Signieren" asks whether to close anyway (No runs the step again, Yes closes). A
+    ' send error shows its message and "Sende-Fehler", then the same question; No sends again. A
+    ' non-numeric port gives its message in both steps; "Abschließen" then keeps the window.
     <Fact>
     Public Sub CloseQuestionsAndPortErrors()
         Dim f = Open(IniText(""))
-        Boxes(Ui.Answer(Sub() Tool(f, "btnSave").PerformClick(), Ui.Press(DialogResult.Yes), Ui.Press(DialogResult.No)), Question, Question)
+        Boxes(Ui.Answer(Sub() Tool(f, "btnSave").PerformClick(), Ui.Press(DialogResult.No), Ui.Press(DialogResult.Yes)), Question, Question)
         Assert.True(f.IsDisposed)
 
         Dim closed As New TcpListener(IPAddress.Loopback, 0)
@@ -180,14 +187,16 @@ Public Class PdfWindowTests
         Dim port = CType(closed.LocalEndpoint, IPEndPoint).Port
         closed.Stop()
         f = Open(IniText(port.ToString))
-        Boxes(Ui.Answer(Sub() Tool(f, "btnSave").PerformClick(), Ui.Press(DialogResult.OK), Ui.Press(DialogResult.OK), Ui.Press(DialogResult.No)),
-              "UDF-Fehler: ", "Alles erledigt: Sende-Fehler", Question)
+        Dim ok = Ui.Press(DialogResult.OK)
+        Boxes(Ui.Answer(Sub() Tool(f, "btnSave").PerformClick(), ok, ok, Ui.Press(DialogResult.No), ok, ok, Ui.Press(DialogResult.Yes)),
+              "UDF-Fehler: ", "Alles erledigt: Sende-Fehler", Question, "UDF-Fehler: ", "Alles erledigt: Sende-Fehler", Question)
         Assert.True(f.IsDisposed)
 
         f = Open(IniText("x1"))
         Boxes(Ui.Answer(Sub() Tool(f, "btnStamp").PerformClick(), Ui.Press(DialogResult.Yes), Ui.Press(DialogResult.OK)), Vorab, "Alles erledigt: Konnte Port x1")
         Assert.True(f.Visible)
-        Boxes(Ui.Answer(Sub() Tool(f, "btnSave").PerformClick(), Ui.Press(DialogResult.OK), Ui.Press(DialogResult.No)), "Alles erledigt: Konnte Port x1", Question)
+        Boxes(Ui.Answer(Sub() Tool(f, "btnSave").PerformClick(), ok, Ui.Press(DialogResult.No), ok, Ui.Press(DialogResult.Yes)),
+              "Alles erledigt: Konnte Port x1", Question, "Alles erledigt: Konnte Port x1", Question)
         Assert.True(f.IsDisposed)
     End Sub
 

@@ -606,8 +606,8 @@ Public Class FormDocumentPDF
             ' Removes the field annotation so the same field cannot match again.
             pdfDoc.Pages(Page).Annotations.Remove(annot)
 
-            ' A new stream replaces ms after every field, and the viewer is reloaded with the
-            ' stamped PDF.
+            ' A new stream replaces ms after the field, and the viewer is reloaded with the
+            ' stamped PDF. A click matches one field, so the loop ends after it.
             Me.ms = New MemoryStream
             pdfDoc.Save(Me.ms)
             ms.Position = 0
@@ -635,6 +635,7 @@ Public Class FormDocumentPDF
             xbrush = Nothing
             b64 = Nothing
             sc = Nothing
+            Exit For
 
         Next
 
@@ -788,7 +789,7 @@ Public Class FormDocumentPDF
                 Dim res2 = MessageBox.Show("Leider konnte die Verbindung zum Signserver nicht hergestellt werden. Möchten Sie dennoch das Dokument schließen? Allerdings können wir dann eine Kopie und die Signaturen nicht an Sie retournieren.", "Achtung, Dokument schließen", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
 
 
-                If res2 = Windows.Forms.DialogResult.No Then
+                If res2 = Windows.Forms.DialogResult.Yes Then
                     documentClosed = True
                     Me.Close()
                     MyBase.Dispose()
