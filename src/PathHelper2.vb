@@ -11,37 +11,45 @@ Friend Class PathHelper2
     End Function
 
     ''' <summary>
-    ''' Opens the settings file in the system's editor; a failure is shown in a message box.
+    ''' Opens the settings file in the system's editor, on Unix through xdg-open (Mono's shell
+    ''' execute does not hand a document to it); a failure is shown in a message box.
     ''' </summary>
     Public Shared Sub ConfigSignatureWorkflow()
         Try
-            Process.Start(SettingsFile())
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                Process.Start(New ProcessStartInfo("xdg-open", """" & SettingsFile() & """") With {.UseShellExecute = False})
+            Else
+                Process.Start(SettingsFile())
+            End If
         Catch ex As Exception
             MessageBox.Show(ex.Message & vbCrLf & SettingsFile(), "Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
     ''' <summary>
-    ''' The on-screen keyboard of one dialog: sv() when it opens, sw() from its picture button,
-    ''' sx() when it closes. The program is [Settings] Keyboard of the settings file, osk.exe when
-    ''' the key is absent; when it cannot be started the dialog goes on without it.
+    ''' The on-screen keyboard of one dialog: sv() reads and keeps the program, sw() starts it
+    ''' (reading it first where sv() was not called) unless the one it started still runs, sx()
+    ''' ends that one. The program is [Settings] Keyboard of the settings file, osk.exe when the key
+    ''' is absent or empty; when it cannot be started the dialog goes on without it.
     ''' </summary>
     Public Class FormState
 
         Private keyboard As Process = Nothing
+        Private program As String = Nothing
 
         Public Sub sv()
+            program = New Ini.IniFile(SettingsFile()).ReadString("Settings", "Keyboard", "")
+            If program = "" Then program = "osk.exe"
+        End Sub
+
+        Public Sub sw()
+            If program Is Nothing Then sv()
             If keyboard IsNot Nothing AndAlso Not keyboard.HasExited Then Return
-            Dim program As String = New Ini.IniFile(SettingsFile()).ReadString("Settings", "Keyboard", "osk.exe")
             Try
                 keyboard = Process.Start(New ProcessStartInfo(program) With {.UseShellExecute = False})
             Catch
                 keyboard = Nothing
             End Try
-        End Sub
-
-        Public Sub sw()
-            sv()
         End Sub
 
         Public Sub sx()

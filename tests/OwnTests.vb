@@ -5,24 +5,42 @@ Imports SignatureServer
 Public Class OwnTests
 
     ' Under the test runner Application.ExecutablePath is the runner's exe.
-    Private Shared ReadOnly Ini As String = Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), "SignatureServer.ini")
+    Friend Shared ReadOnly Ini As String = Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), "SignatureServer.ini")
 
-    ''' <summary>A keyboard program that notes its process id in log, then waits.</summary>
-    Private Shared Function Keyboard(log As String) As String
-        Dim script = Path.Combine(Path.GetTempPath(), "kbd_" & Guid.NewGuid().ToString("N") & ".sh")
-        File.WriteAllText(script, "#!/bin/sh" & vbLf & "echo $$ >> '" & log & "'" & vbLf & "exec sleep 60" & vbLf)
-        Process.Start("chmod", "+x " & script).WaitForExit()
+    ''' <summary>An executable shell script at script that runs body.</summary>
+    Private Shared Function Program(script As String, body As String) As String
+        File.WriteAllText(script, "#!/bin/sh" & vbLf & body & vbLf)
+        Process.Start("chmod", "+x '" & script & "'").WaitForExit()
         Return script
     End Function
 
-    Private Shared Function Started(log As String, count As Integer) As Integer()
+    ''' <summary>A keyboard program (at script, else in the temp folder) that notes its process id in log, then waits.</summary>
+    Friend Shared Function Keyboard(log As String, Optional script As String = Nothing) As String
+        Return Program(If(script, Path.Combine(Path.GetTempPath(), "kbd_" & Guid.NewGuid().ToString("N") & ".sh")), "echo $$ >> '" & log & "'" & vbLf & "exec sleep 60")
+    End Function
+
+    ''' <summary>The lines in log once it has count of them (10 s at most).</summary>
+    Private Shared Function Lines(log As String, count As Integer) As String()
         Dim until = Date.Now.AddSeconds(10)
         While Date.Now < until AndAlso (Not File.Exists(log) OrElse File.ReadAllLines(log).Length < count)
             Threading.Thread.Sleep(50)
         End While
         Threading.Thread.Sleep(300)
-        Return If(File.Exists(log), File.ReadAllLines(log).Select(Function(l) CInt(l)).ToArray(), {})
+        Return If(File.Exists(log), File.ReadAllLines(log), {})
     End Function
+
+    Private Shared Function Started(log As String, count As Integer) As Integer()
+        Return Lines(log, count).Select(Function(l) CInt(l)).ToArray()
+    End Function
+
+    ''' <summary>A new empty folder put first on PATH; Finally sets PATH back to SystemPath and deletes it.</summary>
+    Private Shared Function OnPath() As String
+        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "path_" & Guid.NewGuid().ToString("N"))).FullName
+        Environment.SetEnvironmentVariable("PATH", dir & ":" & SystemPath)
+        Return dir
+    End Function
+
+    Private Shared ReadOnly SystemPath As String = Environment.GetEnvironmentVariable("PATH")
 
     ''' <summary>Running and not a zombie.</summary>
     Private Shared Function Alive(pid As Integer) As Boolean
@@ -32,7 +50,7 @@ Public Class OwnTests
     End Function
 
     <Fact>
-    Public Sub TextDialog_StartsKeyboardFromSettings_PictureButtonRestartsIt_CloseEndsIt()
+    Public Sub TextDialog_PictureButtonStartsKeyboardFromSettings_AndRestartsIt_CloseEndsIt()
         Dim log = Path.GetTempFileName()
         File.Delete(log)
         Dim script = Keyboard(log)
@@ -46,8 +64,10 @@ Public Class OwnTests
                           result = dialog.ShowDialog()
                       End Sub,
                       Sub(f)
-                          ' Opening started one; the picture button leaves the running one alone.
+                          ' Opening starts none; the picture button starts one, then leaves it alone.
                           Dim picture = Ui.Find(Of Button)(f, ResourceStrings.LookupString(22696))
+                          Assert.Empty(Started(log, 0))
+                          picture.PerformClick()
                           Assert.Single(Started(log, 1))
                           picture.PerformClick()
                           Dim first = Started(log, 2)
@@ -72,41 +92,59 @@ Public Class OwnTests
     End Sub
 
     <Fact>
-    Public Sub TextDialog_GoesOnWithoutKeyboard_WhenItCannotStart()
-        ' No Keyboard key: osk.exe, absent here.
-        File.WriteAllText(Ini, "[Settings]" & vbCrLf)
+    Public Sub TextDialog_EmptyKeyboardIsOskExe_GoesOnWithoutItUntilItStarts()
+        ' An empty Keyboard value means osk.exe, looked up on PATH: absent at the first click, there at the second.
+        File.WriteAllText(Ini, "[Settings]" & vbCrLf & "Keyboard=" & vbCrLf)
+        Dim dir = OnPath()
         Try
             Dim result As DialogResult
+            Dim pids As Integer() = Nothing
             Dim captions = Ui.Answer(Sub()
                                          Using dialog As New FormEingabe
                                              result = dialog.ShowDialog()
                                          End Using
                                      End Sub,
                                      Sub(f)
-                                         Ui.Find(Of Button)(f, ResourceStrings.LookupString(22696)).PerformClick()
+                                         Dim picture = Ui.Find(Of Button)(f, ResourceStrings.LookupString(22696))
+                                         picture.PerformClick()
+                                         Keyboard(Path.Combine(dir, "log"), Path.Combine(dir, "osk.exe"))
+                                         picture.PerformClick()
+                                         pids = Started(Path.Combine(dir, "log"), 1)
                                          Ui.Press(DialogResult.OK)(f)
                                      End Sub)
             Assert.Equal(DialogResult.OK, result)
             Assert.Single(captions)
+            Assert.Single(pids)
         Finally
+            Environment.SetEnvironmentVariable("PATH", SystemPath)
             File.Delete(Ini)
+            Directory.Delete(dir, True)
         End Try
     End Sub
 
     <Fact>
     Public Sub Ende_OpensSettingsFile_MessageWhenNoEditorTakesIt()
         File.WriteAllText(Ini, "[Settings]" & vbCrLf)
+        Dim dir = OnPath()
         Try
             Using form As New FormDocument
-                Dim bar = Ui.All(form).OfType(Of ToolStrip).First()
-                ' Mono 6.8 hands no document to an editor, so here the message box names the file.
-                Dim captions = Ui.Answer(Sub() bar.Items("btnEnd").PerformClick(), Ui.Press(DialogResult.OK))
+                Dim ende = Sub() Ui.All(form).OfType(Of ToolStrip).First().Items("btnEnd").PerformClick()
+                ' An xdg-open that notes its argument.
+                Dim opener = Program(Path.Combine(dir, "xdg-open"), "echo ""$1"" >> '" & dir & "/log'")
+                Assert.Empty(Ui.Answer(ende))
+                Assert.Equal({Ini}, Lines(Path.Combine(dir, "log"), 1))
+                ' No xdg-open on PATH: the message box names the file.
+                File.Delete(opener)
+                Environment.SetEnvironmentVariable("PATH", dir)
+                Dim captions = Ui.Answer(ende, Ui.Press(DialogResult.OK))
                 Assert.Single(captions)
                 Assert.StartsWith("Fehler: ", captions(0))
                 Assert.EndsWith(vbCrLf & Ini, captions(0))
             End Using
         Finally
+            Environment.SetEnvironmentVariable("PATH", SystemPath)
             File.Delete(Ini)
+            Directory.Delete(dir, True)
         End Try
     End Sub
 End Class

@@ -39,7 +39,8 @@ Public Class PdfSendTests
     End Function
 
     ' Job 1: the signature field signed in FormSign, the checkbox checked with its note, "Beruf"
-    ' filled in the XML: "Konfig" sends UDF, DOC and SIGN, shows the success message and closes.
+    ' filled in the XML: "Konfig" sends UDF, DOC and SIGN, shows the success message and closes;
+    ' clearing the note fields starts no on-screen keyboard.
     <Fact>
     Public Sub Konfig_SendsUdfDocAndSign_AndCloses()
         Dim port As Integer
@@ -56,7 +57,15 @@ Public Class PdfSendTests
         field("S19127EinwilligungS19147").Text = "Allergie"
         Dim signature = CType(GetType(FormDocument).GetField("lstDataStamp", Flags).GetValue(doc), List(Of FormDocument.SignatureData)).Single().dataXML
 
-        Assert.Equal({Sent}, Ui.Answer(Click(doc, "btnKonfiguration")))
+        Dim keys = Path.GetTempFileName()
+        File.Delete(keys)
+        Dim keyboard = OwnTests.Keyboard(keys)
+        File.WriteAllText(OwnTests.Ini, "[Settings]" & vbCrLf & "Keyboard=" & keyboard & vbCrLf)
+        Try
+            Assert.Equal({Sent}, Ui.Answer(Click(doc, "btnKonfiguration")))
+        Finally
+            File.Delete(OwnTests.Ini)
+        End Try
         Assert.True(doc.IsDisposed)
         Assert.True(got.Wait(10000))
         Dim e = got.Result
@@ -80,6 +89,8 @@ Public Class PdfSendTests
         Using hmac As New HMACSHA256(Encoding.UTF8.GetBytes(AppConstants.SecondaryValue))
             Assert.Equal(Convert.ToBase64String(hmac.ComputeHash(Encoding.UTF8.GetBytes(signature))), stamp.Elements.GetString("/Contents"))
         End Using
+        Assert.False(File.Exists(keys))
+        File.Delete(keyboard)
     End Sub
 
     ' Job 2: "Signieren" asks first; No keeps the window, Yes sends UDF only, marked not executed,
