@@ -54,6 +54,8 @@ Public Class WordProcessorTests
         Assert.True(w.Document_LoadFromMemory(Text.Encoding.UTF8.GetBytes("a" & img & "b" & img), BinaryStreamType.InternalUnicodeFormat))
         Assert.Equal({0, 1}, w.textControl1.Images.Cast(Of TXTextControl.Image).Select(Function(i) i.ID))
         Assert.False(w.Document_LoadFromMemory(Nothing, BinaryStreamType.InternalUnicodeFormat))
+        ' Loaded, not edited: a new document asks nothing.
+        Assert.Empty(Ui.Answer(Sub() w.Document_New()))
         ' Save needs a folder in the name.
         w.Document_FileName = "ohne.tx"
         Assert.False(w.Document_Save())
@@ -61,8 +63,8 @@ Public Class WordProcessorTests
         w.textControl1.Text = "neu"
         Assert.True(w.Document_Save())
         Assert.Equal("neu", File.ReadAllText(path))
-        ' A changed document asks first; No discards.
-        w.Document_Changed = True
+        ' An edit asks first; No discards.
+        w.textControl1.Selection.Text = "!"
         Assert.Equal({"Warnung!: Änderungen vorhanden!" & vbLf & "Dokument speichern?"}, Ui.Answer(Sub() w.Document_New(), Ui.Press(DialogResult.No)))
         Assert.Equal("", w.textControl1.Text)
         Assert.Equal("S19981", w.Document_FileName)
@@ -205,12 +207,19 @@ Public Class WordProcessorTests
         Dim v = View("Seite eins[[pagebreak]]" & vbLf & "Seite zwei")
         Dim tx = v.textControl1
         Assert.Equal(2, tx.Pages)
-        Dim changed = 0
+        ' Shown and painted, so that the view can scroll.
+        Dim shown As New Form()
+        shown.Controls.Add(v)
+        shown.Show()
+        tx.Refresh()
+        Dim changed = 0, scrolled = 0
         v.OnPageChanged = Sub(s, e) changed += 1
+        v.OnVScroll = Sub(s, e) scrolled += 1
         v.GotoPage(2)
         Assert.Equal(2, tx.InputPosition.Page)
         Assert.Equal(11, tx.InputPosition.TextPosition)
         Assert.Equal(1, changed)
+        Assert.Equal(1, scrolled)
         Assert.Equal({": Keine Seite gefunden."}, Ui.Answer(Sub() v.GotoPage(3)))
         Assert.Equal({": Keine Seite gefunden."}, Ui.Answer(Sub() v.GotoPage(0)))
         v.ViewMode = ControlTextView.ViewModeEnum.Email
@@ -230,6 +239,34 @@ Public Class WordProcessorTests
         tx.EditMode = EditMode.Edit
         v.DisableEditing()
         Assert.Equal(EditMode.ReadAndSelect, tx.EditMode)
+        shown.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub Drop_ImageFileBehindALineAndIntoATableCell()
+        Dim v = View("Erste Zeile" & vbLf & "[[table row=""a|b""]]" & vbLf & "Ende")
+        Dim tx = v.textControl1
+        Dim png = Tmp(".png")
+        Call New Bitmap(40, 20).Save(png, Imaging.ImageFormat.Png)
+        Using f As New Form()
+            f.Controls.Add(v)
+            f.Show()
+            ' The file dropped at a point of page 1 (twips): the cursor goes there, then the drop.
+            Dim drop = Sub(x As Integer, y As Integer)
+                           Dim o = CType(tx.GetType().GetMethod("PageOrigin", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tx, {1}), PointF)
+                           Dim s = Math.Max(10, tx.ZoomFactor) / 1500.0F
+                           Cursor.Position = tx.PointToScreen(New Point(CInt(o.X + x * s), CInt(o.Y + y * s)))
+                           GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tx,
+                               {New DragEventArgs(New DataObject(DataFormats.FileDrop, {png}), 0, Cursor.Position.X, Cursor.Position.Y, DragDropEffects.All, DragDropEffects.All)})
+                       End Sub
+            ' Behind the end of the first line: the image sits right of its last character.
+            drop(9000, 1200)
+            Dim last = tx.TextChars(10).Bounds
+            Assert.Equal(New Point(last.Right, last.Top), tx.Images.Cast(Of TXTextControl.Image).Single().Location)
+            ' On the table's second cell (its row starts 600 twips under the first line): into that cell.
+            drop(9000, 1134 + 700)
+            Assert.Contains(" image=""0,1,", TxOf(tx))
+        End Using
     End Sub
 
     <Fact>

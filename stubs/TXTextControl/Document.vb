@@ -84,9 +84,10 @@ Namespace TXTextControl
             Changed()
         End Sub
 
-        Public Sub Changed()
+        ''' <summary>Lays out anew; edit: an edit did it (the control raises Changed).</summary>
+        Public Sub Changed(Optional edit As Boolean = False)
             mLayout = Nothing
-            If Owner IsNot Nothing Then Owner.DocumentChanged()
+            If Owner IsNot Nothing Then Owner.DocumentChanged(edit)
         End Sub
 
         Public Sub SelectionMoved(part As TextPart)
@@ -144,12 +145,16 @@ Namespace TXTextControl
             Return l.Start + Math.Min(Math.Max(0, ip.Column), l.Length)
         End Function
 
+        ''' <summary>The line at a point (twips) on a page: the last one from its top down, else the first; Nothing on an empty page.</summary>
+        Public Function LineAt(page As Integer, pt As Point) As LineBox
+            Dim onPage = GetLayout().Lines.Where(Function(x) x.Page = page).ToList()
+            Return If(onPage.LastOrDefault(Function(x) x.Y <= pt.Y), onPage.FirstOrDefault())
+        End Function
+
         ''' <summary>The text position nearest to a point (twips) on a page.</summary>
         Public Function PositionAt(page As Integer, pt As Point) As Integer
-            Dim onPage = GetLayout().Lines.Where(Function(x) x.Page = page).ToList()
-            If onPage.Count = 0 Then Return Main.Chars.Length
-            Dim l = onPage.LastOrDefault(Function(x) x.Y <= pt.Y)
-            If l Is Nothing Then l = onPage(0)
+            Dim l = LineAt(page, pt)
+            If l Is Nothing Then Return Main.Chars.Length
             Dim col = 0
             While col < l.Length AndAlso (l.Xs(col) + l.Xs(col + 1)) \ 2 < pt.X
                 col += 1
@@ -178,6 +183,11 @@ Namespace TXTextControl
             Dim sz = im.SizeTwips
             Dim f = Math.Min(1.0, Math.Min(width / sz.Width, (LinesPerPage - 2) * SlotHeight / sz.Height))
             Return New Size(CInt(sz.Width * f), CInt(sz.Height * f))
+        End Function
+
+        ''' <summary>A table row's height: a line of text, then under it the images of its tallest cell.</summary>
+        Friend Shared Function RowH(row As List(Of TableCell)) As Integer
+            Return RowHeight + row.Max(Function(c) c.Pics.Sum(Function(i) Fit(i, c.Width).Height))
         End Function
 
         Private Shared Function ImagesAt(part As TextPart, p As Integer) As IEnumerable(Of Image)
@@ -243,7 +253,7 @@ Namespace TXTextControl
                     Dim h = Math.Max(textH, If(pics.Count = 0, 0, pics.Max(Function(i) Fit(i, width).Height)))
                     Dim tables = part.TableList.Where(Function(t) inLine(t.mPos)).ToList()
                     Dim frames = part.Frames.Where(Function(f) inLine(f.AnchorPos)).ToList()
-                    Dim blockH = tables.Sum(Function(t) t.Grid.Count * RowHeight + 120) + frames.Sum(Function(f) f.Size.Height + 120)
+                    Dim blockH = tables.Sum(Function(t) t.Grid.Sum(AddressOf RowH) + 120) + frames.Sum(Function(f) f.Size.Height + 120)
                     Dim lineY = y
                     If paginate Then
                         Dim slots = CInt(Math.Ceiling((h + blockH) / SlotHeight))
@@ -299,11 +309,17 @@ Namespace TXTextControl
                             For c = 0 To t.Grid(r).Count - 1
                                 Dim cell = t.Grid(r)(c)
                                 Dim sel = t.SelR1 >= 0 AndAlso r >= t.SelR0 AndAlso r <= t.SelR1 AndAlso c >= t.SelC0 AndAlso c <= t.SelC1
-                                lay.Boxes.Add(New Box With {.Kind = BoxKind.Cell, .Page = page, .R = New Rectangle(cx, by + r * RowHeight, colW * cell.Span, RowHeight), .Text = cell.Text, .Cell = cell, .Fmt = pf, .Selected = sel})
+                                lay.Boxes.Add(New Box With {.Kind = BoxKind.Cell, .Page = page, .R = New Rectangle(cx, by, colW * cell.Span, RowH(t.Grid(r))), .Text = cell.Text, .Cell = cell, .Fmt = pf, .Selected = sel})
+                                Dim iy = by + RowHeight
+                                For Each im In cell.Pics
+                                    lay.Boxes.Add(New Box With {.Kind = BoxKind.Picture, .Page = page, .R = New Rectangle(New Point(cx, iy), Fit(im, cell.Width)), .Img = im})
+                                    iy += Fit(im, cell.Width).Height
+                                Next
                                 cx += colW * cell.Span
                             Next
+                            by += RowH(t.Grid(r))
                         Next
-                        by += t.Grid.Count * RowHeight + 120
+                        by += 120
                     Next
                     For Each fr In frames
                         lay.Boxes.Add(New Box With {.Kind = BoxKind.Frame, .Page = page, .R = New Rectangle(x0, by, fr.Size.Width, fr.Size.Height)})

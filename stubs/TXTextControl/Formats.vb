@@ -194,6 +194,13 @@ Namespace TXTextControl
                             sb.Append(" row=""" & String.Join("|", row.Select(Function(x) Esc(x.Text))) & """")
                             If row.Any(Function(x) x.Span > 1) Then sb.Append(" spans=""" & String.Join(",", row.Select(Function(x) x.Span)) & """")
                         Next
+                        For r = 0 To t.Grid.Count - 1
+                            For k = 0 To t.Grid(r).Count - 1
+                                For Each im In t.Grid(r)(k).Pics
+                                    sb.Append(" image=""" & r & "," & k & "," & im.HorizontalScaling & "," & im.VerticalScaling & "," & Convert.ToBase64String(Png(im)) & """")
+                                Next
+                            Next
+                        Next
                         sb.Append("]]")
                         lineStart = False
                     Next
@@ -368,6 +375,10 @@ Namespace TXTextControl
                     For Each kv In a
                         If kv.Key = "row" Then
                             t.Grid.Add(kv.Value.Split("|"c).Select(Function(c) New TableCell(t) With {.Text = WebUtility.HtmlDecode(c)}).ToList())
+                        ElseIf kv.Key = "image" Then
+                            Dim v = kv.Value.Split(","c)
+                            t.Grid(CInt(v(0)))(CInt(v(1))).Pics.Add(New Image(New Bitmap(New MemoryStream(Convert.FromBase64String(v(4))))) With {
+                                .HorizontalScaling = CInt(v(2)), .VerticalScaling = CInt(v(3)), .SaveMode = ImageSaveMode.SaveAsData, .Owner = part, .mPos = t.mPos})
                         ElseIf kv.Key = "spans" AndAlso t.Grid.Count > 0 Then
                             Dim spans = kv.Value.Split(","c)
                             For c = 0 To Math.Min(spans.Length, t.Grid.Last.Count) - 1

@@ -168,9 +168,15 @@ Namespace TXTextControl
             mPart = part
         End Sub
 
-        ''' <summary>In the text at the position (-1: the input position).</summary>
+        ''' <summary>In the text at the position (-1: the input position); while the input position is at a table, into its current cell.</summary>
         Public Function Add(image As Image, textPosition As Integer) As Boolean
-            Return Put(image, If(textPosition < 0, mPart.Selection.Start, textPosition), Nothing, 0)
+            Dim tbl = If(mPart.Doc IsNot Nothing AndAlso mPart Is mPart.Doc.Main, New TableCollection(mPart.Doc).GetItem(), Nothing)
+            If tbl Is Nothing OrElse image.Owner IsNot Nothing Then Return Put(image, If(textPosition < 0, mPart.Selection.Start, textPosition), Nothing, 0)
+            image.Owner = mPart
+            image.mPos = tbl.mPos
+            tbl.Current.Pics.Add(image)
+            mPart.Doc.Changed(True)
+            Return True
         End Function
 
         Public Function Add(image As Image, alignment As HorizontalAlignment, textPosition As Integer, mode As ImageInsertionMode) As Boolean
@@ -179,12 +185,16 @@ Namespace TXTextControl
             Return Add(image, textPosition)
         End Function
 
-        ''' <summary>MoveWithText: in the text at the position; else fixed at the location on that position's page.</summary>
+        ''' <summary>
+        ''' MoveWithText: in the text at the position; else fixed on the page at the location measured
+        ''' from the top left of the (main text's) paragraph at that position.
+        ''' </summary>
         Public Function Add(image As Image, location As Point, textPosition As Integer, mode As ImageInsertionMode) As Boolean
             image.InsertionMode = mode
             Dim pos = If(textPosition < 0, mPart.Selection.Start, textPosition)
             If (mode And ImageInsertionMode.MoveWithText) <> 0 Then Return Put(image, pos, Nothing, 0)
-            Return Put(image, pos, location, mPart.Doc.PageOf(mPart, pos))
+            Dim l = mPart.Doc.LineOf(mPart.ParaStart(pos))
+            Return Put(image, pos, location + New Size(l.Xs(0), l.Y), l.Page)
         End Function
 
         ''' <summary>Fixed at the location on the input position's page.</summary>
@@ -216,14 +226,14 @@ Namespace TXTextControl
                 image.AbsPage = Math.Max(1, page)
             End If
             mPart.Pics.Add(image)
-            If mPart.Doc IsNot Nothing Then mPart.Doc.Changed()
+            If mPart.Doc IsNot Nothing Then mPart.Doc.Changed(True)
             Return True
         End Function
 
         Public Function Remove(image As Image) As Boolean
             If image.Owner Is Nothing Then Return False
             image.Owner.Pics.Remove(image)
-            If image.Owner.Doc IsNot Nothing Then image.Owner.Doc.Changed()
+            If image.Owner.Doc IsNot Nothing Then image.Owner.Doc.Changed(True)
             image.Owner = Nothing
             Return True
         End Function
@@ -265,7 +275,7 @@ Namespace TXTextControl
         Friend Function CopyOf() As Table
             Dim c As New Table(0, 0)
             For Each row In Grid
-                c.Grid.Add(row.Select(Function(x) New TableCell(c) With {.Text = x.Text, .Span = x.Span}).ToList())
+                c.Grid.Add(row.Select(Function(x) New TableCell(c) With {.Text = x.Text, .Span = x.Span, .Pics = x.Pics.ToList()}).ToList())
             Next
             Return c
         End Function
@@ -295,7 +305,7 @@ Namespace TXTextControl
                 CurRow = Math.Min(CurRow, Grid.Count - 1)
                 CurCol = Math.Min(CurCol, Grid(CurRow).Count - 1)
             End If
-            If Owner.Doc IsNot Nothing Then Owner.Doc.Changed()
+            If Owner.Doc IsNot Nothing Then Owner.Doc.Changed(True)
         End Sub
 
         Friend Sub SelectCells(r0 As Integer, c0 As Integer, r1 As Integer, c1 As Integer)
@@ -377,6 +387,8 @@ Namespace TXTextControl
         Friend Table As Table
         Public Property Text As String = ""
         Friend Span As Integer = 1
+        ''' <summary>Images in the cell, drawn under its text.</summary>
+        Friend Pics As New List(Of Image)
         Public ReadOnly Property CellFormat As New TableCellFormat
 
         Friend Sub New(table As Table)
@@ -394,6 +406,12 @@ Namespace TXTextControl
             Dim r = Table.Grid.FindIndex(Function(row) row.Contains(Me))
             Dim c = Table.Grid(r).IndexOf(Me)
             Table.SelectCells(r, c, r, c)
+        End Sub
+
+        ''' <summary>Makes it the cell with the input position.</summary>
+        Friend Sub MakeCurrent()
+            Table.CurRow = Table.Grid.FindIndex(Function(row) row.Contains(Me))
+            Table.CurCol = Table.Grid(Table.CurRow).IndexOf(Me)
         End Sub
     End Class
 
@@ -474,7 +492,7 @@ Namespace TXTextControl
             If rows < 1 OrElse columns < 1 Then Return False
             Dim t As New Table(rows, columns) With {.Owner = mDoc.Main, .mPos = mDoc.Main.Selection.Start}
             mDoc.Main.TableList.Add(t)
-            mDoc.Changed()
+            mDoc.Changed(True)
             Return True
         End Function
         Public Function GetItem() As Table
@@ -485,7 +503,7 @@ Namespace TXTextControl
             Dim t = GetItem()
             If t Is Nothing Then Return False
             mDoc.Main.TableList.Remove(t)
-            mDoc.Changed()
+            mDoc.Changed(True)
             Return True
         End Function
         Public Property GridLines As Boolean

@@ -1,8 +1,8 @@
 ' Stand-in for the word-processor control (namespace TXTextControl): the on-screen TextControl and
 ' the ServerTextControl. A plain model written from the callers, not the real product: the control
-' draws the laid-out pages plainly (fields marked, images), scrolls, and raises TextFieldClicked,
-' ImageClicked and PageChanged; dialogs WinForms has (font, print preview) are shown, the others
-' answer Cancel.
+' draws the laid-out pages plainly (fields marked, images), scrolls, takes drops, and raises
+' TextFieldClicked, ImageClicked, PageChanged, Changed and VScroll; dialogs WinForms has (font, print
+' preview) are shown, the others answer Cancel.
 Imports System.Drawing.Printing
 
 Namespace TXTextControl
@@ -17,6 +17,10 @@ Namespace TXTextControl
         Public Event TextFieldClicked As TextFieldEventHandler
         Public Event ImageClicked As ImageEventHandler
         Public Event PageChanged As EventHandler
+        ''' <summary>An edit changed the document (text, a field's text, images, tables).</summary>
+        Public Event Changed As EventHandler
+        Public Event VScroll As EventHandler
+        Private mScrollY As Integer
 
         Public Sub New()
             Doc = New Document(Me)
@@ -25,6 +29,7 @@ Namespace TXTextControl
             AutoScroll = True
             BackColor = Color.White
             SetStyle(ControlStyles.Selectable, True)
+            AllowDrop = True
         End Sub
 
         Public Property EditMode As EditMode = EditMode.Edit
@@ -72,6 +77,7 @@ Namespace TXTextControl
             Set(value As Point)
                 AutoScrollPosition = New Point(CInt(Math.Max(0, value.X) * Scale), CInt(Math.Max(0, value.Y) * Scale))
                 Invalidate()
+                CheckVScroll()
             End Set
         End Property
 
@@ -86,7 +92,7 @@ Namespace TXTextControl
                 m.Pics.Clear()
                 m.Frames.Clear()
                 m.TableList.Clear()
-                m.Edit(0, m.Chars.Length, If(value, ""), m.DefaultFormat)
+                m.Edit(0, m.Chars.Length, If(value, ""), m.DefaultFormat, False)
                 Doc.Main.Selection.Start = 0
             End Set
         End Property
@@ -175,8 +181,9 @@ Namespace TXTextControl
             End If
         End Sub
 
-        Friend Sub DocumentChanged()
+        Friend Sub DocumentChanged(edit As Boolean)
             Invalidate()
+            If edit Then RaiseEvent Changed(Me, EventArgs.Empty)
         End Sub
 
         Public Sub Clear()
@@ -432,8 +439,7 @@ Namespace TXTextControl
             Dim hit = Doc.GetLayout().Boxes.LastOrDefault(Function(b) b.Page = page AndAlso b.R.Contains(t) AndAlso b.Kind <> BoxKind.Text AndAlso b.Kind <> BoxKind.Frame)
             If hit IsNot Nothing AndAlso hit.Kind = BoxKind.Cell Then
                 Dim tbl = hit.Cell.Table
-                tbl.CurRow = tbl.Grid.FindIndex(Function(r) r.Contains(hit.Cell))
-                tbl.CurCol = tbl.Grid(tbl.CurRow).IndexOf(hit.Cell)
+                hit.Cell.MakeCurrent()
                 If tbl.Owner Is Doc.Main Then InputPosition = New InputPosition(tbl.mPos)
                 Return
             End If
@@ -446,6 +452,32 @@ Namespace TXTextControl
             Else
                 RaiseEvent TextFieldClicked(Me, New TextFieldEventArgs(hit.Field))
             End If
+        End Sub
+
+        ''' <summary>A drop on a table cell makes it the current cell, as a click does, then DragDrop is raised.</summary>
+        Protected Overrides Sub OnDragDrop(e As DragEventArgs)
+            Dim page As Integer
+            Dim t = ToTwips(PointToClient(New Point(e.X, e.Y)), page)
+            Dim hit = Doc.GetLayout().Boxes.LastOrDefault(Function(b) b.Page = page AndAlso b.Kind = BoxKind.Cell AndAlso b.R.Contains(t))
+            If hit IsNot Nothing Then hit.Cell.MakeCurrent()
+            MyBase.OnDragDrop(e)
+        End Sub
+
+        Protected Overrides Sub OnScroll(se As ScrollEventArgs)
+            MyBase.OnScroll(se)
+            CheckVScroll()
+        End Sub
+
+        Protected Overrides Sub OnMouseWheel(e As MouseEventArgs)
+            MyBase.OnMouseWheel(e)
+            CheckVScroll()
+        End Sub
+
+        ''' <summary>Raises VScroll when the view has scrolled vertically.</summary>
+        Private Sub CheckVScroll()
+            If AutoScrollPosition.Y = mScrollY Then Return
+            mScrollY = AutoScrollPosition.Y
+            RaiseEvent VScroll(Me, EventArgs.Empty)
         End Sub
 
         Protected Overrides Function IsInputKey(keyData As Keys) As Boolean
@@ -521,11 +553,15 @@ Namespace TXTextControl
                 Return New TextChar(textPosition, New Rectangle(l.Xs(c), l.Y, l.Xs(c + 1) - l.Xs(c), l.Height))
             End Get
         End Property
+        ''' <summary>The character at a client point; with nearest, behind a line's end its last character.</summary>
         Public Function GetItem(location As Point, nearest As Boolean) As TextChar
             Dim page As Integer
             Dim t = mTx.ToTwips(location, page)
             If page = 0 Then Return Nothing
-            Return Item(mTx.Doc.PositionAt(page, t))
+            Dim pos = mTx.Doc.PositionAt(page, t)
+            Dim l = mTx.Doc.LineAt(page, t)
+            If nearest AndAlso l IsNot Nothing AndAlso l.Length > 0 Then pos = Math.Min(pos, l.Start + l.Length - 1)
+            Return Item(pos)
         End Function
     End Class
 

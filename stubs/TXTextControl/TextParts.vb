@@ -91,8 +91,11 @@ Namespace TXTextControl
             End Get
         End Property
 
-        ''' <summary>Replaces length characters at start by text; fields, images, frames and tables move with the text.</summary>
-        Friend Sub Edit(start As Integer, length As Integer, text As String, fmt As CharFormat)
+        ''' <summary>
+        ''' Replaces length characters at start by text; fields, images, frames and tables move with the
+        ''' text. A change by editing (not by setting the control's Text) raises the control's Changed.
+        ''' </summary>
+        Friend Sub Edit(start As Integer, length As Integer, text As String, fmt As CharFormat, Optional editing As Boolean = True)
             Dim delta = text.Length - length
             ' What sits inside a deleted range goes with it.
             If length > 0 Then
@@ -129,7 +132,7 @@ Namespace TXTextControl
             For Each t In TableList
                 t.mPos = mapAnchor(t.mPos)
             Next
-            If Doc IsNot Nothing Then Doc.Changed()
+            If Doc IsNot Nothing Then Doc.Changed(editing AndAlso (length > 0 OrElse text <> ""))
         End Sub
 
         ''' <summary>The format text typed at pos gets.</summary>
