@@ -29,11 +29,17 @@ Public Class FieldTests
         Return CType(doc.controlTextView.xmlDocument.SelectSingleNode("/S18957/entry[S18948='" & id & "']"), XmlElement)
     End Function
 
-    ''' <summary>A mouse press in the middle of r (twips on page 1), as the stand-in takes it from the mouse.</summary>
-    Private Shared Sub Press(tx As TextControl, r As Rectangle)
+    ''' <summary>The client point of a point in twips on page 1, as the stand-in lays the page out.</summary>
+    Friend Shared Function ClientPoint(tx As TextControl, x As Double, y As Double) As Point
         Dim o = CType(GetType(TextControl).GetMethod("PageOrigin", Flags).Invoke(tx, {1}), PointF)
         Dim s = CSng(GetType(TextControl).GetProperty("Scale", Flags).GetValue(tx))
-        GetType(TextControl).GetMethod("OnMouseDown", Flags).Invoke(tx, {New MouseEventArgs(MouseButtons.Left, 1, CInt(o.X + (r.X + r.Width / 2) * s), CInt(o.Y + (r.Y + r.Height / 2) * s), 0)})
+        Return New Point(CInt(o.X + x * s), CInt(o.Y + y * s))
+    End Function
+
+    ''' <summary>A mouse press in the middle of r (twips on page 1), as the stand-in takes it from the mouse.</summary>
+    Private Shared Sub Press(tx As TextControl, r As Rectangle)
+        Dim p = ClientPoint(tx, r.X + r.Width / 2, r.Y + r.Height / 2)
+        GetType(TextControl).GetMethod("OnMouseDown", Flags).Invoke(tx, {New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0)})
     End Sub
 
     ''' <summary>Clicks the field and answers the dialogs; returns their captions.</summary>

@@ -253,9 +253,7 @@ Public Class WordProcessorTests
             f.Show()
             ' The file dropped at a point of page 1 (twips): the cursor goes there, then the drop.
             Dim drop = Sub(x As Integer, y As Integer)
-                           Dim o = CType(tx.GetType().GetMethod("PageOrigin", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tx, {1}), PointF)
-                           Dim s = Math.Max(10, tx.ZoomFactor) / 1500.0F
-                           Cursor.Position = tx.PointToScreen(New Point(CInt(o.X + x * s), CInt(o.Y + y * s)))
+                           Cursor.Position = tx.PointToScreen(FieldTests.ClientPoint(tx, x, y))
                            GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tx,
                                {New DragEventArgs(New DataObject(DataFormats.FileDrop, {png}), 0, Cursor.Position.X, Cursor.Position.Y, DragDropEffects.All, DragDropEffects.All)})
                        End Sub

@@ -7,7 +7,8 @@ Namespace SignatureServer
 ''' </summary>
 Friend Module Program
     Sub Main(ByVal args As String())
-        If args.Length < 2 OrElse (args.Length = 2 AndAlso Not args(1).EndsWith(".pdf", StringComparison.OrdinalIgnoreCase)) Then
+        Dim isPdf As Boolean = args.Length >= 2 AndAlso args(1).EndsWith(".pdf", StringComparison.OrdinalIgnoreCase)
+        If args.Length < 2 OrElse (args.Length = 2 AndAlso Not isPdf) Then
             Console.WriteLine("Aufruf: SignatureServer.exe <info.ini> <Dokument> [Felder.xml]")
             Return
         End If
@@ -18,14 +19,14 @@ Friend Module Program
         Dim data As Byte() = Nothing
         Try
             info = File.ReadAllText(args(0))
-            If args(1).EndsWith(".pdf", StringComparison.OrdinalIgnoreCase) Then data = File.ReadAllBytes(args(1))
+            If isPdf Then data = File.ReadAllBytes(args(1))
         Catch ex As Exception
             Console.WriteLine("Datei nicht lesbar: " & If(info Is Nothing, args(0), args(1)) & " (" & ex.Message & ")")
             Return
         End Try
         ' The windows append lines to the INI text.
         If Not info.EndsWith(vbLf) Then info &= vbCrLf
-        If data IsNot Nothing Then
+        If isPdf Then
             Application.Run(New FormDocumentPDF With {.infoData = info, .documentData = data})
             Return
         End If
