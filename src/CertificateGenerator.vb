@@ -85,7 +85,7 @@ Friend Class CertificateGenerator
 		Dim certGen As X509V3CertificateGenerator = New X509V3CertificateGenerator()
 		Dim CN As X509Name = New X509Name("CN=" + RSA_CERT_MASTER_NAME)
 		certGen.SetSerialNumber(serialNumber)
-		certGen.SetIssuerDN(cacert.IssuerDN)
+		certGen.SetIssuerDN(cacert.SubjectDN)
 		certGen.SetNotBefore(notBefore)
 		certGen.SetNotAfter(notAfter)
 		certGen.SetSubjectDN(CN)

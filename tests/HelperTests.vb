@@ -213,13 +213,14 @@ Public Class HelperTests
         Assert.Equal({"CN=The Bishop of Much Marcle", "CN=The Bishop of Much Marcle"}, {cert.SubjectDN.ToString(), cert.IssuerDN.ToString()})
         Assert.True(store.GetKey(keyAlias(store)).Key.IsPrivate)
         cert.Verify(cert.GetPublicKey())
-        ' a CA certificate and key made with the self-signed job's steps
+        ' a CA certificate and key made with the self-signed job's steps, issued by another name:
+        ' the new certificate's issuer is the CA's subject
         Dim keys As New RsaKeyPairGenerator()
         keys.Init(New KeyGenerationParameters(New SecureRandom(), 2048))
         Dim ca = keys.GenerateKeyPair()
         Dim caGen As New X509V1CertificateGenerator()
         caGen.SetSerialNumber(BigInteger.One)
-        caGen.SetIssuerDN(New X509Name("CN=Test-CA"))
+        caGen.SetIssuerDN(New X509Name("CN=Test-Root"))
         caGen.SetSubjectDN(New X509Name("CN=Test-CA"))
         caGen.SetNotBefore(DateTime.Today)
         caGen.SetNotAfter(DateTime.Today.AddYears(2))
