@@ -149,6 +149,7 @@ Friend Class DatabaseAccess
                         Dim sBuilder As New StringBuilder
                         sBuilder.AppendLine("update  signature")
                         sBuilder.AppendLine("set     version = @version, filename = @filename, transferblocked = @transferblocked, transfernr = @transfernr")
+                        sBuilder.AppendLine("where   id_absender = @id_absender")
 
                         DBcmnd = New NpgsqlCommand(sBuilder.ToString, Connection)
                         ' Parameters
@@ -157,6 +158,7 @@ Friend Class DatabaseAccess
                         DBcmnd.Parameters.AddWithValue("@filename", FullFileName)
                         DBcmnd.Parameters.AddWithValue("@transferblocked", False)
                         DBcmnd.Parameters.AddWithValue("@transfernr", 0)
+                        DBcmnd.Parameters.AddWithValue("@id_absender", id_absender)
 
                         DBcmnd.ExecuteNonQuery()
 

@@ -74,10 +74,11 @@ Public Class DatabaseTests
     <Fact>
     Public Sub InsertRecord_UpdatesRowsThenInsertsNewRow()
         Dim db = Connected()
-        Sql(db, "insert into signature (version, filename, transferblocked, transfernr) values (4, 'alt.pdf', true, 3)")
+        ' The update changes the sender's rows; another sender's row stays as it was.
+        Sql(db, "insert into signature (id_absender, version, filename, transferblocked, transfernr) values (7, 4, 'alt.pdf', true, 3), (3, 2, 'fremd.pdf', true, 1)")
         Dim von As New DateTime(2024, 1, 2, 3, 4, 5), bis As New DateTime(2025, 6, 7)
         Assert.True(db.InsertRecord(7, "C:\Archiv\neu.pdf", von, bis, "Meier", "Vertrag"))
-        Assert.Equal("5|C:\Archiv\neu.pdf|false|0;" &
+        Assert.Equal("7|5|C:\Archiv\neu.pdf|false|0;3|2|fremd.pdf|true|1;" &
                      "7|2024-01-02 03:04:05|2025-06-07 00:00:00|Meier|Vertrag|5||true|0|false|0|-|-",
                      Rows(db, "id_absender, validfrom, validto, signaturename, signaturebeschreibung, version, filename, " &
                               "transferblocked::text, transfernr, deleted::text, id_projekt, fileformat, creator"))
@@ -90,10 +91,10 @@ Public Class DatabaseTests
         ' Empty table: version stays 0, the update changes nothing and no row is inserted.
         Assert.False(db.InsertRecord(7, "a.pdf", Date.Today, Date.Today, "N", "B"))
         Assert.Equal(0L, Sql(db, "select count(*) from signature"))
-        ' A NULL version counts as 0 and becomes 1, written to every row.
-        Sql(db, "insert into signature (filename) values ('a.pdf'), ('b.pdf')")
+        ' A NULL version counts as 0 and becomes 1, written to every row of the sender.
+        Sql(db, "insert into signature (id_absender, filename) values (8, 'a.pdf'), (8, 'b.pdf')")
         Assert.True(db.InsertRecord(8, "c.pdf", Date.Today, Date.Today, "N", "B"))
-        Assert.Equal("1|c.pdf;1|c.pdf;8|1|", Rows(db, "id_absender, version, filename"))
+        Assert.Equal("8|1|c.pdf;8|1|c.pdf;8|1|", Rows(db, "id_absender, version, filename"))
         db.Disconnect()
     End Sub
 
