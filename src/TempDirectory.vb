@@ -13,7 +13,12 @@ Friend Class TempDirectory
         Public TempDirectories As List(Of String) = New List(Of String)
 
         Protected Overrides Sub Finalize()
-                DeleteTempDirectories()
+                ' A file still open in a folder makes Delete throw; on the finalizer thread that
+                ' would end the process, so the folders are then left.
+                Try
+                        DeleteTempDirectories()
+                Catch ex As IOException
+                End Try
                 MyBase.Finalize()
         End Sub
 
