@@ -46,7 +46,7 @@ Public Class HelperTests
     Public Sub IniFile_ReadAndWriteRules()
         Dim ini As New Ini.IniFile()
         ini.Text = "[A]" & vbLf & "n=42" & vbLf & "groß=3000000000" & vbLf & "wort=true" & vbLf & "zwei=2"
-        Assert.Equal("", ini.ReadString("A", "fehlt", "vorgabe"))
+        Assert.Equal("vorgabe", ini.ReadString("A", "fehlt", "vorgabe"))
         Assert.Equal("vorgabe", ini.ReadString("B", "n", "vorgabe"))
         Assert.Equal({42, 7, 7}, {ini.ReadInteger("a", "N", 7), ini.ReadInteger("A", "groß", 7), ini.ReadInteger("B", "n", 7)})
         Assert.Equal({True, True, False}, {ini.ReadBool("A", "zwei", False), ini.ReadBool("A", "wort", True), ini.ReadBool("A", "wort", False)})

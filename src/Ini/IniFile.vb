@@ -85,6 +85,7 @@ Namespace Ini
 
 			For Each sect In Me.sectionList
 				If sect.Section.Equals(sSection, StringComparison.CurrentCultureIgnoreCase) Then
+					If Not sect.KeyExists(sIdentifier) Then Exit For
 					' Wert ermitteln
 					sValue = sect.GetValue(sIdentifier)
 					Return True
@@ -430,8 +431,7 @@ Namespace Ini
 		''' <returns>On success, returns the read value. On error, returns the default value</returns>
 		Public Function ReadString(ByVal Section As String, ByVal Key As String, ByVal DefaultValue As String) As String
 			' DefaultValue is passed ByRef into GetValue, which overwrites it only when the
-			' section exists. For an existing section the result is whatever the section returns
-			' for the key, so the default applies only when the section is absent.
+			' section holds the key, so a missing section or key gives the default.
 			Me.GetValue(Section, Key, DefaultValue)
 			Return DefaultValue
 		End Function
