@@ -59,6 +59,8 @@ Friend Module GraphicsHelper
         ' Manifest resource names are case-sensitive; the name "Logo" is looked up as
         ' Signature.Resources.Images.Logo.png.
         Dim bytes As Byte() = ReadResourceBytes($"Signature.Resources.Images.{imagePath}.png")
+        ' A missing resource has been shown by ReadResourceBytes; no bitmap then.
+        If bytes Is Nothing Then Return Nothing
         Dim bitmap As Bitmap
         Using stream As New MemoryStream(bytes)
             bitmap = New Bitmap(stream)

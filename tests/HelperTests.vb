@@ -185,6 +185,10 @@ Public Class HelperTests
         Dim shown = Ui.Answer(Sub() bytes = GraphicsHelper.ReadResourceBytes("Fehlt.png"), Ui.Press(DialogResult.OK))
         Assert.Null(bytes)
         Assert.StartsWith(LocalizationStringKey.Error & ": ", shown.Single())
+        ' a bitmap without a resource: the same message, then Nothing
+        shown = Ui.Answer(Sub() logo = GraphicsHelper.LoadResourceBitmap("Fehlt"), Ui.Press(DialogResult.OK))
+        Assert.Null(logo)
+        Assert.StartsWith(LocalizationStringKey.Error & ": ", shown.Single())
     End Sub
 
     <Fact>
