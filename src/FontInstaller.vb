@@ -6,20 +6,21 @@ Friend Class FontInstaller
 	''' <returns>True наличия шрифта на системе</returns>
 	Public Function IsFontInstalled(ByVal fontName As String) As Boolean
 		' получаем список всех шрифтов в системе
-		Dim installFonts As New System.Drawing.Text.InstalledFontCollection()
-		Dim collection As System.Drawing.FontFamily()
-		collection = installFonts.Families
-		Dim i As Integer
-		For i = 0 To collection.Length - 1
-			Dim Font As System.Drawing.FontFamily
-			Font = collection(i)
-			' The match is case-insensitive but on the whole family name, so a partial name never
-			' matches.
-			If (String.Compare(fontName, Font.Name, True) = 0) Then
-				Return (True)
-			End If
+		Using installFonts As New System.Drawing.Text.InstalledFontCollection()
+			Dim collection As System.Drawing.FontFamily()
+			collection = installFonts.Families
+			Dim i As Integer
+			For i = 0 To collection.Length - 1
+				Dim Font As System.Drawing.FontFamily
+				Font = collection(i)
+				' The match is case-insensitive but on the whole family name, so a partial name never
+				' matches.
+				If (String.Compare(fontName, Font.Name, True) = 0) Then
+					Return (True)
+				End If
 
-		Next
+			Next
+		End Using
 		Return (False)
 	End Function
 

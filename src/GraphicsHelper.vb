@@ -11,16 +11,18 @@ Friend Module GraphicsHelper
     ''' 96 DPI gives 96 pixels.
     ''' </summary>
     Public Function TwipsToPixelsX(ByRef TX As TXTextControl.TextControl, point As Integer) As Single
-        Dim g As Graphics = TX.CreateGraphics()
-        Return CSng(point * (1 / 1440) * g.DpiX)
+        Using g As Graphics = TX.CreateGraphics()
+            Return CSng(point * (1 / 1440) * g.DpiX)
+        End Using
     End Function
 
     ''' <summary>
     ''' Same conversion on the vertical axis using DpiY; 720 twips at 120 DPI gives 60 pixels.
     ''' </summary>
     Public Function TwipsToPixelsY(ByRef TX As TXTextControl.TextControl, point As Integer) As Single
-        Dim g As Graphics = TX.CreateGraphics()
-        Return CSng(point * (1 / 1440) * g.DpiY)
+        Using g As Graphics = TX.CreateGraphics()
+            Return CSng(point * (1 / 1440) * g.DpiY)
+        End Using
     End Function
 
     ''' <summary>
@@ -69,6 +71,7 @@ Friend Module GraphicsHelper
         Using graphics = Drawing.Graphics.FromImage(ret)
             graphics.DrawImage(bitmap, 0, 0)
         End Using
+        bitmap.Dispose()
         Return ret
     End Function
 
@@ -78,8 +81,9 @@ Friend Module GraphicsHelper
     ''' </summary>
     Public Function ReadResourceText(path As String) As String
         Dim m_Assembly As Assembly = Assembly.GetExecutingAssembly
-        Dim sr As System.IO.StreamReader = New StreamReader(m_Assembly.GetManifestResourceStream(path))
-        Return sr.ReadToEnd()
+        Using sr As System.IO.StreamReader = New StreamReader(m_Assembly.GetManifestResourceStream(path))
+            Return sr.ReadToEnd()
+        End Using
     End Function
 
     ''' <summary>

@@ -66,12 +66,14 @@ Public Class DMLogging
                                 sw = File.CreateText(m_Path)
                         End If
 
-                        sw.WriteLine("Datum und Zeit: {0}", DateTime.Now.ToString("dd.MM.yyyy HH:mm:ss.fff"))
-                        sw.WriteLine("Kategorie: {0}", logCategory)
-                        sw.WriteLine("Message: {0}", logMessage)
-                        sw.WriteLine("Ergebnis: {0}", logResult)
-                        sw.WriteLine("-------------------------------------------------------")
-                        sw.Close()
+                        Using sw
+                                sw.WriteLine("Datum und Zeit: {0}", DateTime.Now.ToString("dd.MM.yyyy HH:mm:ss.fff"))
+                                sw.WriteLine("Kategorie: {0}", logCategory)
+                                sw.WriteLine("Message: {0}", logMessage)
+                                sw.WriteLine("Ergebnis: {0}", logResult)
+                                sw.WriteLine("-------------------------------------------------------")
+                                sw.Close()
+                        End Using
 
                 Catch ex As Exception
                         MessageBox.Show(ex.Message, "Fehler in Log-Routine", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -99,11 +101,13 @@ Public Class DMLogging
                                 sw = File.CreateText(m_Path)
                         End If
 
-                        sw.WriteLine("Datum und Zeit: {0}", DateTime.Now.ToString("dd.MM.yyyy HH:mm:ss.fff"))
-                        sw.WriteLine("-------------------------------------------------------")
-                        sw.WriteLine(Text)
-                        sw.WriteLine("-------------------------------------------------------")
-                        sw.Close()
+                        Using sw
+                                sw.WriteLine("Datum und Zeit: {0}", DateTime.Now.ToString("dd.MM.yyyy HH:mm:ss.fff"))
+                                sw.WriteLine("-------------------------------------------------------")
+                                sw.WriteLine(Text)
+                                sw.WriteLine("-------------------------------------------------------")
+                                sw.Close()
+                        End Using
 
                 Catch ex As Exception
                         MessageBox.Show(ex.Message, "Fehler in Log-Routine", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)

@@ -302,24 +302,26 @@ Namespace Ini
 				' until the writer is closed.
 				Dim fstream As FileStream = New FileStream(FileName, FileMode.Create, FileAccess.Write, FileShare.None)
 				Dim writer As StreamWriter = New StreamWriter(fstream, System.Text.Encoding.Default)
-				Do
-					For Each sect As IniSection In Me.sectionList
-						writer.WriteLine("[" + sect.Section + "]")
-						For Each kv As IniKeyValue In sect.KeyValueList
-							writer.WriteLine(kv.Key & "=" & kv.Value)
+				Using writer
+					Do
+						For Each sect As IniSection In Me.sectionList
+							writer.WriteLine("[" + sect.Section + "]")
+							For Each kv As IniKeyValue In sect.KeyValueList
+								writer.WriteLine(kv.Key & "=" & kv.Value)
+							Next
+							' Leerzeile ausgeben
+							writer.WriteLine("")
 						Next
-						' Leerzeile ausgeben
-						writer.WriteLine("")
-					Next
 
-					' Daten abschließen
-					writer.Close()
+						' Daten abschließen
+						writer.Close()
 
-					writer = Nothing
-					' This Do block runs exactly once, and Exit Do leaves it after the single
-					' pass.
-					Exit Do
-				Loop
+						writer = Nothing
+						' This Do block runs exactly once, and Exit Do leaves it after the single
+						' pass.
+						Exit Do
+					Loop
+				End Using
 				Return True
 			Catch ex As IOException
 				MessageBox.Show(ex.ToString())

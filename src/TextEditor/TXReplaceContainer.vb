@@ -53,6 +53,7 @@ Public Class TXReplaceContainer
         ' Twips are 1440 per inch. At 96 DPI the factor is 15, so 400 pixels become 6000 twips;
         ' fractions are truncated.
         scaleFact = 1440 / gr.DpiX
+        gr.Dispose()
         nResult = CInt(Math.Truncate(nPixel * scaleFact))
         Return nResult
     End Function
@@ -103,12 +104,15 @@ Public Class TXReplaceContainer
         Using g As Graphics = Graphics.FromImage(b)
             Dim unit As GraphicsUnit = GraphicsUnit.Pixel
             g.Clear(Color.White)
-            Dim sf As New StringFormat
-            sf.Alignment = StringAlignment.Center
-            sf.LineAlignment = StringAlignment.Center
+            Using sf As New StringFormat
+                sf.Alignment = StringAlignment.Center
+                sf.LineAlignment = StringAlignment.Center
 
-            ' Alpha 64 of 255 draws the text at about 25 percent opacity.
-            g.DrawString(s, New System.Drawing.Font("Arial", 90, FontStyle.Bold, GraphicsUnit.Pixel), New SolidBrush(Color.FromArgb(64, Color.Black)), b.GetBounds(unit), sf)
+                ' Alpha 64 of 255 draws the text at about 25 percent opacity.
+                Using font As New System.Drawing.Font("Arial", 90, FontStyle.Bold, GraphicsUnit.Pixel), brush As New SolidBrush(Color.FromArgb(64, Color.Black))
+                    g.DrawString(s, font, brush, b.GetBounds(unit), sf)
+                End Using
+            End Using
         End Using
         Return b
     End Function
@@ -990,11 +994,12 @@ Public Class TXReplaceContainer
     Public Function ByteArrayToFile(ByVal FileName As String, ByVal ByteArray() As Byte) As Boolean
         Try
             ' FileMode.Create overwrites an existing file.
-            Dim fileStream As New System.IO.FileStream(FileName, IO.FileMode.Create, IO.FileAccess.Write)
-            With fileStream
-                .Write(ByteArray, 0, ByteArray.Length)
-                fileStream.Close()
-            End With
+            Using fileStream As New System.IO.FileStream(FileName, IO.FileMode.Create, IO.FileAccess.Write)
+                With fileStream
+                    .Write(ByteArray, 0, ByteArray.Length)
+                    fileStream.Close()
+                End With
+            End Using
             Return True
         Catch ex As Exception
             MessageBox.Show(ex.ToString,
