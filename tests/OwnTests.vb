@@ -1,7 +1,7 @@
 Imports SignatureServer
 
 ' The program's own pieces as its jobs reach them: the text dialogs' on-screen keyboard named in
-' SignatureServer.ini and the Ende button's settings file.
+' SignatureServer.ini and the Konfig button's settings file.
 Public Class OwnTests
 
     ' Under the test runner Application.ExecutablePath is the runner's exe.
@@ -123,20 +123,20 @@ Public Class OwnTests
     End Sub
 
     <Fact>
-    Public Sub Ende_OpensSettingsFile_MessageWhenNoEditorTakesIt()
+    Public Sub Konfig_OpensSettingsFile_MessageWhenNoEditorTakesIt()
         File.WriteAllText(Ini, "[Settings]" & vbCrLf)
         Dim dir = OnPath()
         Try
             Using form As New FormDocument
-                Dim ende = Sub() Ui.All(form).OfType(Of ToolStrip).First().Items("btnEnd").PerformClick()
+                Dim konfig = Sub() Ui.All(form).OfType(Of ToolStrip).First().Items("btnKonfiguration").PerformClick()
                 ' An xdg-open that notes its argument.
                 Dim opener = Program(Path.Combine(dir, "xdg-open"), "echo ""$1"" >> '" & dir & "/log'")
-                Assert.Empty(Ui.Answer(ende))
+                Assert.Empty(Ui.Answer(konfig))
                 Assert.Equal({Ini}, Lines(Path.Combine(dir, "log"), 1))
                 ' No xdg-open on PATH: the message box names the file.
                 File.Delete(opener)
                 Environment.SetEnvironmentVariable("PATH", dir)
-                Dim captions = Ui.Answer(ende, Ui.Press(DialogResult.OK))
+                Dim captions = Ui.Answer(konfig, Ui.Press(DialogResult.OK))
                 Assert.Single(captions)
                 Assert.StartsWith("Fehler: ", captions(0))
                 Assert.EndsWith(vbCrLf & Ini, captions(0))

@@ -1,6 +1,6 @@
 ' FormDocument's toolbar (issue 5): example/'s document and XML opened as the program's start does,
-' a TcpListener on loopback as the sign server, the boxes answered through Ui. "Ende" is
-' OwnTests.Ende_OpensSettingsFile_MessageWhenNoEditorTakesIt.
+' a TcpListener on loopback as the sign server, the boxes answered through Ui. "Konfig" is
+' OwnTests.Konfig_OpensSettingsFile_MessageWhenNoEditorTakesIt.
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Reflection
@@ -38,13 +38,14 @@ Public Class PdfSendTests
         Return Sub() Ui.All(doc).OfType(Of ToolStrip).First().Items(name).PerformClick()
     End Function
 
-    ' Job 1: the signature field signed in FormSign, the checkbox checked with its note, "Beruf"
-    ' filled in the XML: "Konfig" sends UDF, DOC and SIGN, shows the success message and closes;
-    ' clearing the note fields starts no on-screen keyboard.
+    ' Job 1: the signature field signed in FormSign, the checkbox checked with its note (quotes and
+    ' euro sign: code page 1252), "Beruf" filled in the XML: "Signieren" sends UDF, DOC and SIGN
+    ' (AES-256 zip), shows the success message and closes; clearing the note fields starts no
+    ' on-screen keyboard.
     <Fact>
-    Public Sub Konfig_SendsUdfDocAndSign_AndCloses()
+    Public Sub Signieren_SendsUdfDocAndSign_AndCloses()
         Dim port As Integer
-        Dim got = Receive(port)
+        Dim got = Receive(port, True)
         Dim doc = Open(port.ToString)
         Dim tx = doc.controlTextView.textControl1
         Dim field = Function(name As String) tx.ApplicationFields.Cast(Of TXTextControl.ApplicationField).First(Function(f) f.Name = name)
@@ -54,7 +55,8 @@ Public Class PdfSendTests
                                                     Ui.Press(DialogResult.OK)(f)
                                                 End Sub)
         press(field("Einwilligung"))
-        field("S19127EinwilligungS19147").Text = "Allergie"
+        Dim note = "Allergie „Nüsse" & ChrW(&H201C) & " 5 €"
+        field("S19127EinwilligungS19147").Text = note
         Dim signature = CType(GetType(FormDocument).GetField("lstDataStamp", Flags).GetValue(doc), List(Of FormDocument.SignatureData)).Single().dataXML
 
         Dim keys = Path.GetTempFileName()
@@ -62,7 +64,7 @@ Public Class PdfSendTests
         Dim keyboard = OwnTests.Keyboard(keys)
         File.WriteAllText(OwnTests.Ini, "[Settings]" & vbCrLf & "Keyboard=" & keyboard & vbCrLf)
         Try
-            Assert.Equal({Sent}, Ui.Answer(Click(doc, "btnKonfiguration")))
+            Assert.Equal({Sent}, Ui.Answer(Click(doc, "btnSend")))
         Finally
             File.Delete(OwnTests.Ini)
         End Try
@@ -74,8 +76,8 @@ Public Class PdfSendTests
         Assert.Equal({"localhost", "1", "Behandlungsvertrag", "Max Mustermann", "1", SystemInformation.ComputerName},
                      {u.ReadString("PrinterSender", "MessageHost", ""), u.ReadString("General", "PageCount", ""), u.ReadString("General", "Type", ""),
                       u.ReadString("General", "Name1", ""), u.ReadString("Signature", "Json", ""), u.ReadString("Computer", "Name", "")})
-        Dim boxes = Enumerable.Range(0, 6).Select(Function(i) Encoding.GetEncoding(28591).GetString(Convert.FromBase64String(u.ReadString("TextBox", i.ToString, "")))).ToList()
-        Assert.Equal("Einwilligung: Allergie", boxes(0))
+        Dim boxes = Enumerable.Range(0, 6).Select(Function(i) Encoding.GetEncoding(1252).GetString(Convert.FromBase64String(u.ReadString("TextBox", i.ToString, "")))).ToList()
+        Assert.Equal("Einwilligung: " & note, boxes(0))
         Assert.Contains("Beruf: Lehrer", boxes)
         Dim xml As New XmlDocument
         xml.Load(New MemoryStream(e("SIGN")))
@@ -93,16 +95,16 @@ Public Class PdfSendTests
         File.Delete(keyboard)
     End Sub
 
-    ' Job 2: "Signieren" asks first; No keeps the window, Yes sends UDF only, marked not executed,
+    ' Job 2: "Ende" asks first; No keeps the window, Yes sends UDF only, marked not executed,
     ' and closes it.
     <Fact>
-    Public Sub Signieren_NoKeepsWindow_YesSendsUdfOnlyAndCloses()
+    Public Sub Ende_NoKeepsWindow_YesSendsUdfOnlyAndCloses()
         Dim port As Integer
         Dim got = Receive(port)
         Dim doc = Open(port.ToString)
-        Assert.StartsWith(Unsigned, Ui.Answer(Click(doc, "btnSend"), Ui.Press(DialogResult.No)).Single())
+        Assert.StartsWith(Unsigned, Ui.Answer(Click(doc, "btnEnd"), Ui.Press(DialogResult.No)).Single())
         Assert.False(doc.IsDisposed)
-        Assert.StartsWith(Unsigned, Ui.Answer(Click(doc, "btnSend"), Ui.Press(DialogResult.Yes)).Single())
+        Assert.StartsWith(Unsigned, Ui.Answer(Click(doc, "btnEnd"), Ui.Press(DialogResult.Yes)).Single())
         Assert.True(doc.IsDisposed)
         Assert.True(got.Wait(10000))
         Assert.Equal({"UDF"}, got.Result.Keys)
@@ -138,18 +140,18 @@ Public Class PdfSendTests
         doc.Close()
     End Sub
 
-    ' "Konfig": a port that is not a number gives its message and the retry question, Yes builds
+    ' "Signieren": a port that is not a number gives its message and the retry question, Yes builds
     ' and asks again, No closes; no port (or no host) goes straight to the retry question; nobody
-    ' listening gives the send error, its message and the question. "Signieren" with a port that
+    ' listening gives the send error, its message and the question. "Ende" with a port that
     ' is not a number shows the message and keeps the window.
     <Fact>
     Public Sub PortHostAndSendErrorRules()
         Dim doc = Open("x1")
         Assert.Equal({BadPort & "x1", Retry, BadPort & "x1", Retry},
-                     Ui.Answer(Click(doc, "btnKonfiguration"), Ui.Press(DialogResult.OK), Ui.Press(DialogResult.Yes), Ui.Press(DialogResult.OK), Ui.Press(DialogResult.No)))
+                     Ui.Answer(Click(doc, "btnSend"), Ui.Press(DialogResult.OK), Ui.Press(DialogResult.Yes), Ui.Press(DialogResult.OK), Ui.Press(DialogResult.No)))
         Assert.True(doc.IsDisposed)
         doc = Open("")
-        Assert.Equal({Retry}, Ui.Answer(Click(doc, "btnKonfiguration"), Ui.Press(DialogResult.No)))
+        Assert.Equal({Retry}, Ui.Answer(Click(doc, "btnSend"), Ui.Press(DialogResult.No)))
         Assert.True(doc.IsDisposed)
 
         Dim l As New TcpListener(IPAddress.Loopback, 0)
@@ -157,12 +159,12 @@ Public Class PdfSendTests
         Dim free = CType(l.LocalEndpoint, IPEndPoint).Port
         l.Stop()
         doc = Open(free.ToString)
-        Dim boxes = Ui.Answer(Click(doc, "btnKonfiguration"), Ui.Press(DialogResult.OK), Ui.Press(DialogResult.OK), Ui.Press(DialogResult.No))
+        Dim boxes = Ui.Answer(Click(doc, "btnSend"), Ui.Press(DialogResult.OK), Ui.Press(DialogResult.OK), Ui.Press(DialogResult.No))
         Assert.StartsWith("Sende-Fehler: ", boxes(0))
         Assert.Equal({"Übertragung: Das Dokument konnte nicht übertragen werden.", Retry}, boxes.Skip(1))
 
         doc = Open("x1")
-        Assert.Equal({Unsigned, BadPort & "x1"}, Ui.Answer(Click(doc, "btnSend"), Ui.Press(DialogResult.Yes), Ui.Press(DialogResult.OK)).Select(Function(c) If(c.StartsWith(Unsigned), Unsigned, c)))
+        Assert.Equal({Unsigned, BadPort & "x1"}, Ui.Answer(Click(doc, "btnEnd"), Ui.Press(DialogResult.Yes), Ui.Press(DialogResult.OK)).Select(Function(c) If(c.StartsWith(Unsigned), Unsigned, c)))
         Assert.False(doc.IsDisposed)
         doc.Close()
     End Sub

@@ -67,7 +67,7 @@ Partial Class FormDocument
         Me.btnKonfiguration.Size = New System.Drawing.Size(63, 51)
         Me.btnKonfiguration.Text = "Konfig"
         Me.btnKonfiguration.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
-        AddHandler Me.btnKonfiguration.Click, AddressOf Me.ButtonSendMessage
+        AddHandler Me.btnKonfiguration.Click, AddressOf Me.btnKonfiguration_Click
         '
         'ButtonOpenFile
         '
@@ -88,7 +88,7 @@ Partial Class FormDocument
         Me.btnSend.Size = New System.Drawing.Size(69, 51)
         Me.btnSend.Text = "Signieren"
         Me.btnSend.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
-        AddHandler Me.btnSend.Click, AddressOf Me.btnEnd_Click
+        AddHandler Me.btnSend.Click, AddressOf Me.ButtonSendMessage
         '
         'btnEnd
         '
@@ -100,7 +100,7 @@ Partial Class FormDocument
         Me.btnEnd.Text = "Ende"
         Me.btnEnd.TextAlign = System.Drawing.ContentAlignment.BottomCenter
         Me.btnEnd.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
-        AddHandler Me.btnEnd.Click, AddressOf Me.btnKonfiguration_Click
+        AddHandler Me.btnEnd.Click, AddressOf Me.btnEnd_Click
         '
         'btnDrawing
         '

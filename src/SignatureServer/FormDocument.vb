@@ -217,6 +217,8 @@ Public Class FormDocument
                     pdfDocument.AddAnnot(PDFAnnotStamp)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    pdfDocument.Close()
+                    pdfDocument.Dispose()
                     Return
                 End Try
 
@@ -230,6 +232,8 @@ Public Class FormDocument
                 pdfDocument.AddSignature(signature)
             Catch ex As Exception
                 MessageBox.Show(ex.Message, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                pdfDocument.Close()
+                pdfDocument.Dispose()
                 Return
             End Try
 
@@ -261,14 +265,14 @@ Public Class FormDocument
                 End If
 
                 Dim datastring As String = textCheck
-                ' Each character is narrowed to one byte through CByte(AscW(...)). "Ja" gives
-                ' bytes 4A 61 and is stored as "SmE=". A character above U+00FF makes CByte throw
-                ' OverflowException, which this method does not catch.
+                ' Each character is narrowed to one byte of code page 1252 (Latin-1 with the euro
+                ' sign and typographic quotes). "Ja" gives bytes 4A 61 and is stored as "SmE=". A
+                ' character the code page lacks becomes "?".
                 Dim ChArray() As Char = datastring.ToCharArray
                 Dim binArray(ChArray.Length - 1) As Byte
 
                 For f As Integer = 0 To ChArray.Length - 1
-                    binArray(f) = CByte(AscW(ChArray(f)))
+                    binArray(f) = Encoding.GetEncoding(1252).GetBytes(ChArray, f, 1)(0)
                 Next
 
                 iniOut.WriteString(My.Resources.Resource.section_text_box, anzCheckboxen.ToString, Convert.ToBase64String(binArray))
@@ -279,7 +283,7 @@ Public Class FormDocument
                 Dim ChArray() As Char = dataText.ToCharArray
                 Dim binArray(ChArray.Length - 1) As Byte
                 For f As Integer = 0 To ChArray.Length - 1
-                    binArray(f) = CByte(AscW(ChArray(f)))
+                    binArray(f) = Encoding.GetEncoding(1252).GetBytes(ChArray, f, 1)(0)
                 Next
                 iniOut.WriteString(My.Resources.Resource.section_text_box, anzCheckboxen.ToString, Convert.ToBase64String(binArray))
                 anzCheckboxen += 1
@@ -348,7 +352,7 @@ Public Class FormDocument
     End Sub
 
     ''' <summary>
-    ''' This handler is wired to the "Signieren" button. It sends only the INI data, marked as not
+    ''' This handler is wired to the "Ende" button. It sends only the INI data, marked as not
     ''' sent, with no PDF and no XML.
     ''' </summary>
     Private Sub btnEnd_Click(sender As Object, e As EventArgs)
@@ -443,8 +447,8 @@ Public Class FormDocument
     End Sub
 
     ''' <summary>
-    ''' Sends one password-protected BZip2 archive to Host:Port and returns True as soon as the
-    ''' bytes are written. No reply is read. While it runs, a FormSendMessage window is shown.
+    ''' Sends one password-protected (AES-256) Deflate archive to Host:Port and returns True as soon
+    ''' as the bytes are written. No reply is read. While it runs, a FormSendMessage window is shown.
     ''' </summary>
     Public Shared Function Send(
                                  ByVal Host As String,
@@ -503,10 +507,12 @@ Public Class FormDocument
 
             Dim zipZip As New ZipFile
             zipZip.CompressionLevel = Zlib.CompressionLevel.BestCompression
+            ' Deflate, as DotNetZip cannot read back BZip2 entries encrypted with AES.
             zipZip.CompressionMethod =
-                CompressionMethod.BZip2
+                CompressionMethod.Deflate
 
             zipZip.Password = My.Resources.Resource.pw_zip
+            zipZip.Encryption = EncryptionAlgorithm.WinZipAes256
 
             zipZip.AddEntry(My.Resources.Resource.dataInfo_txt, output)
             ' The PDF and XML entries are omitted when Nothing is passed, as on cancel, leaving
@@ -563,7 +569,7 @@ Public Class FormDocument
     End Sub
 
     ''' <summary>
-    ''' This handler is wired to the "Ende" button.
+    ''' This handler is wired to the "Konfig" button.
     ''' </summary>
     Private Sub btnKonfiguration_Click(sender As Object, e As EventArgs)
         PathHelper2.ConfigSignatureWorkflow()
@@ -730,7 +736,10 @@ Public Class FormDocument
 
                     ImageStream.Position = 0
 
-                    Dim realImg = New Bitmap(ImageStream)
+                    Dim streamImg = New Bitmap(ImageStream)
+                    ' A copy, as GDI+ needs the stream for the whole life of a bitmap read from it.
+                    Dim realImg = New Bitmap(streamImg)
+                    streamImg.Dispose()
                     ImageStream.Dispose()
 
                     Dim FormImage =
@@ -753,6 +762,8 @@ Public Class FormDocument
                         realImg.Dispose()
                         tXControl.Update()
                     End If
+                    FormImage.BackgroundImage.Dispose()
+                    FormImage.Dispose()
                 End If
 
                 ' Only the first non-null image is handled.
