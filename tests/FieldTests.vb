@@ -228,7 +228,8 @@ Public Class FieldTests
     End Sub
 
     ' Job 9: a drawing put in as an image with the field's ID; a click on it reopens the last
-    ' drawing and replaces the image. The values' Base64 image is the background.
+    ' drawing and replaces the image (an entry without ID is skipped). The values' Base64 image is
+    ' the background.
     <Fact>
     Public Sub DrawingEntry_InsertedAsImage_ImageClickReplacesIt()
         Using doc = Open()
@@ -245,6 +246,7 @@ Public Class FieldTests
             Assert.Equal(start - 1, img.TextPosition)
 
             Dim background As Bitmap = Nothing
+            doc.controlTextView.xmlDocument.DocumentElement.PrependChild(doc.controlTextView.xmlDocument.CreateElement("entry"))
             Ui.Answer(Sub() Press(tx, New Rectangle(img.Location, New Size(300, 300))),
                       Sub(f)
                           background = CType(CType(f, FormDrawing).BackgroundImage.Clone(), Bitmap)

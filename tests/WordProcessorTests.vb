@@ -68,9 +68,9 @@ Public Class WordProcessorTests
         Assert.Equal({"Warnung!: Änderungen vorhanden!" & vbLf & "Dokument speichern?"}, Ui.Answer(Sub() w.Document_New(), Ui.Press(DialogResult.No)))
         Assert.Equal("", w.textControl1.Text)
         Assert.Equal("S19981", w.Document_FileName)
-        ' Document_New leaves the flag set, so loading asks again.
-        Assert.Equal({"Warnung!: Änderungen vorhanden!" & vbLf & "Dokument speichern?", "Fehler: Dokument /nicht/da.tx konnte nicht geöffnet werden!"},
-                     Ui.Answer(Sub() Assert.False(w.Document_Load("/nicht/da.tx")), Ui.Press(DialogResult.No)))
+        ' Document_New clears the flag, so loading asks nothing.
+        Assert.Equal({"Fehler: Dokument /nicht/da.tx konnte nicht geöffnet werden!"},
+                     Ui.Answer(Sub() Assert.False(w.Document_Load("/nicht/da.tx")), Ui.Press(DialogResult.OK)))
     End Sub
 
     <Fact>
@@ -290,18 +290,18 @@ Public Class WordProcessorTests
             v.CheckForKiosk()
             Assert.True(v.kioskMode)
             Assert.True(Ui.Find(Of Panel)(v, "S21699").Visible)
-            Assert.Equal("Teil eins", tx.Text)
+            Assert.Equal("Teil eins.", tx.Text)
             tx.Selection.Start = 9
             tx.Selection.Text = " neu"
             Ui.Find(Of Button)(v, "S21729").PerformClick()
-            Assert.Equal("Teil zwei", tx.Text)
+            Assert.Equal("Teil zwei.", tx.Text)
             Ui.Find(Of Button)(v, "S21729").PerformClick()
-            Assert.Equal("Teil zwei", tx.Text)
+            Assert.Equal("Teil zwei.", tx.Text)
             Ui.Find(Of Button)(v, "S21518").PerformClick()
-            Assert.Equal("Teil eins neu", tx.Text)
+            Assert.Equal("Teil eins neu.", tx.Text)
             Dim joined As Byte() = Nothing
             v.BuildDocument(joined, BinaryStreamType.InternalUnicodeFormat)
-            Assert.Equal("Teil eins neuTeil zwei", Text.Encoding.UTF8.GetString(joined))
+            Assert.Equal("Teil eins neu.Teil zwei.", Text.Encoding.UTF8.GetString(joined))
             v.BuildDocument(joined, BinaryStreamType.AdobePDF)
             Assert.Equal(1, PdfSharp.Pdf.IO.PdfReader.Open(New MemoryStream(joined), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import).PageCount)
         End Using

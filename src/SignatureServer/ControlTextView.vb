@@ -269,6 +269,7 @@ Public Class ControlTextView
     CheckDocumentChanged()
 
     textControl1.ResetContents()
+    mDocumentChanged = False
     mDocumentFileName = ResourceStrings.LookupString(19981)
 
     'Change measuring unit
@@ -311,6 +312,7 @@ Public Class ControlTextView
     Dim txh = New TXHelperClass(textControl1)
 
     If txh.LoadFromFile(FileName) Then
+      mDocumentChanged = False
       mDocumentFileName = FileName
       Return True
     Else
@@ -355,6 +357,7 @@ Public Class ControlTextView
         Dim txh = New TXHelperClass(textControl1)
 
         If txh.LoadFromFile(.FileName) Then
+          mDocumentChanged = False
           mDocumentFileName = DialogOpenFileName.FileName
           Return True
         Else
@@ -737,6 +740,8 @@ Public Class ControlTextView
           MessageBox.Show(ex.Message, System.Windows.Forms.Application.ProductName, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
           Return False
 
+        Finally
+          img.Dispose()
         End Try
 
       Else
@@ -884,6 +889,7 @@ Public Class ControlTextView
           ' A missing print bitmap means no signature was taken. The field is left in place and
           ' nothing else changes.
           If sign.mPrintBitmap Is Nothing Then
+            sign.Dispose()
             Exit Sub
           End If
 
@@ -915,6 +921,7 @@ Public Class ControlTextView
           If OnSignature IsNot Nothing Then
             OnSignature.Invoke(sign.inkSecureSignature1.Value, sign.mPrintBitmap)
           End If
+          sign.Dispose()
 
         Else
           Dim currentId As Integer = e.TextField.ID
@@ -1214,7 +1221,10 @@ Public Class ControlTextView
                     Dim bytes() As Byte = Convert.FromBase64String(valuesElement.InnerText)
                     Dim stream As New System.IO.MemoryStream(bytes)
 
-                    Dim bmp As New System.Drawing.Bitmap(stream)
+                    Dim streamBmp As New System.Drawing.Bitmap(stream)
+                    ' A copy, as GDI+ needs the stream for the whole life of a bitmap read from it.
+                    Dim bmp As New System.Drawing.Bitmap(streamBmp)
+                    streamBmp.Dispose()
                     stream.Dispose()
 
                     ' Caches the bitmap under the field ID so that ImageClicked can reopen the
@@ -1914,33 +1924,34 @@ Public Class ControlTextView
 
         If tbl IsNot Nothing Then
 
-          Dim img As Drawing.Image = Drawing.Image.FromFile(filePath)
+          Using img As Drawing.Image = Drawing.Image.FromFile(filePath)
 
-          Dim tblCell As TXTextControl.TableCell = tbl.Cells.GetItem()
+            Dim tblCell As TXTextControl.TableCell = tbl.Cells.GetItem()
 
-          If tblCell IsNot Nothing Then
-            'Set alignment
-            tblCell.CellFormat.VerticalAlignment = TXTextControl.VerticalAlignment.Top
+            If tblCell IsNot Nothing Then
+              'Set alignment
+              tblCell.CellFormat.VerticalAlignment = TXTextControl.VerticalAlignment.Top
 
-            ' Scales the image to fill the cell width. The cell width (twips, converted to pixels)
-            ' is divided by the image width. A 300-pixel cell and a 600-pixel image give 50
-            ' percent; a 150-pixel image gives 200 percent. Height uses the same ratio, so the
-            ' aspect ratio is kept.
-            Dim ScaleRatio As Single = GraphicsHelper.TwipsToPixelsX(textControl1, tblCell.Width) / img.Width
-            'reduce image size
+              ' Scales the image to fill the cell width. The cell width (twips, converted to pixels)
+              ' is divided by the image width. A 300-pixel cell and a 600-pixel image give 50
+              ' percent; a 150-pixel image gives 200 percent. Height uses the same ratio, so the
+              ' aspect ratio is kept.
+              Dim ScaleRatio As Single = GraphicsHelper.TwipsToPixelsX(textControl1, tblCell.Width) / img.Width
+              'reduce image size
 
-            moveLeftImage.HorizontalScaling = CInt(Fix(ScaleRatio * 100))
-            moveLeftImage.VerticalScaling = CInt(Fix(ScaleRatio * 100))
+              moveLeftImage.HorizontalScaling = CInt(Fix(ScaleRatio * 100))
+              moveLeftImage.VerticalScaling = CInt(Fix(ScaleRatio * 100))
 
-            moveLeftImage.Alignment = TXTextControl.HorizontalAlignment.Center
-            moveLeftImage.Alignment = TXTextControl.HorizontalAlignment.Center
+              moveLeftImage.Alignment = TXTextControl.HorizontalAlignment.Center
+              moveLeftImage.Alignment = TXTextControl.HorizontalAlignment.Center
 
-            ' Inside a table cell the image goes in at the text position before the paragraph, and
-            ' the above-the-text placement below is skipped.
-            textControl1.Images.Add(moveLeftImage, pgph.Start - 1)
-            Continue For
+              ' Inside a table cell the image goes in at the text position before the paragraph, and
+              ' the above-the-text placement below is skipped.
+              textControl1.Images.Add(moveLeftImage, pgph.Start - 1)
+              Continue For
 
-          End If
+            End If
+          End Using
         End If
 
         ' Outside a table the image floats above the text. pointX is the drop character's offset
@@ -1973,8 +1984,8 @@ Public Class ControlTextView
   Private Sub textControl1_Resize(sender As System.Object, e As System.EventArgs)
 
     ' Zoom follows the width in steps of 10 percent per full 100 pixels. A width of 906 gives 9 *
-    ' 10 = 90 percent, and a width under 100 gives 0.
-    Me.textControl1.ZoomFactor = (Me.textControl1.Width \ 100) * 10
+    ' 10 = 90 percent, and a width under 200 gives 10.
+    Me.textControl1.ZoomFactor = Math.Max(1, Me.textControl1.Width \ 100) * 10
 
   End Sub
 
@@ -2185,6 +2196,9 @@ Public Class ControlTextView
 
     For Each xnode As System.Xml.XmlElement In elements.ChildNodes
       Dim elemId As System.Xml.XmlElement = xnode(ResourceStrings.LookupString(18948))
+      If elemId Is Nothing Then
+        Continue For
+      End If
       'Convert string to int32:
       Dim xid As Integer = Convert.ToInt32(elemId.InnerText)
 
@@ -2228,8 +2242,8 @@ Public Class ControlTextView
             bmpDrafts(e.Image.ID) = newBmp
 
             'altes löschen
-            textControl1.TextParts.GetMainText().Images.Remove(e.Image)
             Dim iIndex As Integer = e.Image.TextPosition
+            textControl1.TextParts.GetMainText().Images.Remove(e.Image)
             'neues einfügen
             textControl1.TextParts.GetMainText().Images.Add(newImage, iIndex)
             textControl1.Update()
@@ -2325,10 +2339,10 @@ Public Class ControlTextView
           If found1 Then
             'select everything within this text.
             tp.Selection.Start = pos
-            ' With pos 20 and the end marker at 50, the length is 50 - 20 - 1 = 29, so the end
+            ' With pos 20 and the end marker at 50, the length is 50 - 20 = 30, so the end
             ' marker is not saved either. Main-text sections therefore lose both markers when the
             ' document is rebuilt.
-            tp.Selection.Length = start - pos - 1
+            tp.Selection.Length = start - pos
 
             Dim selectionData As Byte() = Nothing
             tp.Selection.Save(selectionData, TXTextControl.BinaryStreamType.InternalUnicodeFormat)
