@@ -2241,8 +2241,8 @@ Public Class ControlTextView
             ' drawing.
             bmpDrafts(e.Image.ID) = newBmp
 
-            'altes löschen
             Dim iIndex As Integer = e.Image.TextPosition
+            'altes löschen
             textControl1.TextParts.GetMainText().Images.Remove(e.Image)
             'neues einfügen
             textControl1.TextParts.GetMainText().Images.Add(newImage, iIndex)
