@@ -39,36 +39,60 @@ Public Class DialogTests
         Return r
     End Function
 
+    ' The password is [Settings] Password of SignatureServer.ini: without it (or empty) no entry
+    ' passes, the weekday reversed never does.
     <Fact>
-    Public Sub FormPassword_OkForTodaysWeekdayReversed()
+    Public Sub FormPassword_OkForConfiguredPasswordOnly()
         Dim culture = Thread.CurrentThread.CurrentCulture
+        Dim stillOpen As New List(Of Boolean)
+        File.Delete(OwnTests.Ini)
         Try
             Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
             Dim word = StrReverse({"Sonntag", "Montag", "Dienstag", "Mittwoch", "Donnerstag", "Freitag", "Samstag"}(DateTime.Now.DayOfWeek))
             Using f As New FormPassword()
                 Assert.Equal(DialogResult.OK, Show(f, Sub(d)
-                                                          Ui.Find(Of TextBox)(d, "textBoxPassword").Text = word
-                                                          Click(d, "buttonOK")
+                                                          Dim tb = Ui.Find(Of TextBox)(d, "textBoxPassword")
+                                                          Dim enter = Sub(entry As String)
+                                                                          tb.Text = entry
+                                                                          Click(d, "buttonOK")
+                                                                          stillOpen.Add(d.DialogResult = DialogResult.None)
+                                                                      End Sub
+                                                          enter(word)
+                                                          File.WriteAllText(OwnTests.Ini, "[Settings]" & vbCrLf & "Password=" & vbCrLf)
+                                                          enter("")
+                                                          File.WriteAllText(OwnTests.Ini, "[Settings]" & vbCrLf & "Password=Geheim 7" & vbCrLf)
+                                                          enter(word)
+                                                          enter(StrReverse(DateTime.Now.ToString("ddd")))
+                                                          enter("Geheim 7")
+                                                          If d.DialogResult = DialogResult.None Then d.Close()
                                                       End Sub))
             End Using
         Finally
             Thread.CurrentThread.CurrentCulture = culture
+            File.Delete(OwnTests.Ini)
         End Try
+        Assert.Equal({True, True, True, True, False}, stillOpen)
     End Sub
 
     <Fact>
-    Public Sub FormPassword_WrongWordStaysOpen_ShortForm_Enter_Abbrechen()
+    Public Sub FormPassword_WrongWordStaysOpen_Enter_Abbrechen()
         Dim stillOpen = False
-        Using f As New FormPassword()
-            Assert.Equal(DialogResult.OK, Show(f, Sub(d)
-                                                      Dim tb = Ui.Find(Of TextBox)(d, "textBoxPassword")
-                                                      tb.Text = DateTime.Now.ToString("dddd")
-                                                      Click(d, "buttonOK")
-                                                      stillOpen = d.DialogResult = DialogResult.None
-                                                      tb.Text = StrReverse(DateTime.Now.ToString("ddd"))
-                                                      PressEnter(tb)
-                                                  End Sub))
-        End Using
+        File.WriteAllText(OwnTests.Ini, "[Settings]" & vbCrLf & "Password=Geheim 7" & vbCrLf)
+        Try
+            Using f As New FormPassword()
+                Assert.Equal(DialogResult.OK, Show(f, Sub(d)
+                                                          Dim tb = Ui.Find(Of TextBox)(d, "textBoxPassword")
+                                                          tb.Text = "Geheim"
+                                                          Click(d, "buttonOK")
+                                                          stillOpen = d.DialogResult = DialogResult.None
+                                                          tb.Text = "Geheim 7"
+                                                          PressEnter(tb)
+                                                          If d.DialogResult = DialogResult.None Then d.Close()
+                                                      End Sub))
+            End Using
+        Finally
+            File.Delete(OwnTests.Ini)
+        End Try
         Assert.True(stillOpen)
         Using f As New FormPassword()
             Assert.Equal(DialogResult.Cancel, Show(f, Sub(d) Click(d, "buttonCancel")))

@@ -23,15 +23,13 @@ Public Class FormPassword
         End Set
     End Property
 
+    ''' <summary>
+    ''' The password is [Settings] Password of SignatureServer.ini beside the executable; while it is
+    ''' missing or empty, no entry is valid.
+    ''' </summary>
     Private Function PasswordIsValid(ByVal ergebnis As String) As Boolean
-        Dim jetzt As DateTime = DateTime.Now
-        Dim wochentag As String = jetzt.ToString("dddd")
-        Dim r1 As Char() = wochentag.Reverse.ToArray
-        Dim wochentagKurz As String = DateTime.Now.ToString("ddd")
-        Dim r2 As Char() = wochentagKurz.Reverse.ToArray
-        Dim wochentagSonder As String = DateTime.Now.ToString("dldy")
-        Dim r3 As Char() = wochentagSonder.Reverse.ToArray
-        If (ergebnis = New String(r1)) OrElse (ergebnis = New String(r2)) OrElse (ergebnis = New String(r3)) Then
+        Dim kennwort As String = New Ini.IniFile(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(Application.ExecutablePath), "SignatureServer.ini")).ReadString("Settings", "Password", "")
+        If kennwort <> "" AndAlso ergebnis = kennwort Then
             Return True
         End If
         Return False
