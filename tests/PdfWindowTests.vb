@@ -92,11 +92,15 @@ Public Class PdfWindowTests
     End Sub
 
     ' Job 2: a click on the field opens FormSign once with the INI's signer; Abbrechen leaves the
-    ' field, a signature is drawn over the field's top edge, the field annotation goes (the page's
-    ' next annotation stays), the click is remembered and the viewer is reloaded with the stamped PDF.
+    ' field, a signature is drawn over the field's top edge, as wide as the field also when it is
+    ' wider than the signature, the field annotation goes (the page's next annotation stays), the
+    ' click is remembered and the viewer is reloaded with the stamped PDF. On a PDF with an owner
+    ' password (not to be changed) the stamping fails without a window and the click reports 0.
     <Fact>
     Public Sub SignTimestampField()
         Dim doc = PdfReader.Open(Path.Combine(Repo, "example", "timestamp.pdf"), PdfDocumentOpenMode.Modify)
+        doc.Pages(0).Width = PdfSharp.Drawing.XUnit.FromPoint(842)
+        doc.Pages(0).Annotations(0).Rectangle = New PdfRectangle(New PdfSharp.Drawing.XRect(72, 120, 700, 60))
         doc.Pages(0).Annotations.Add(New PdfSharp.Pdf.Annotations.PdfTextAnnotation With {.Rectangle = New PdfRectangle(New PdfSharp.Drawing.XRect(400, 600, 20, 20))})
         Dim pdf As New MemoryStream
         doc.Save(pdf)
@@ -115,10 +119,20 @@ Public Class PdfWindowTests
         Assert.True(f.SaveDocument(data))
         Dim page = PdfReader.Open(New MemoryStream(data), PdfDocumentOpenMode.Import).Pages(0)
         Assert.Equal("/Text", page.Annotations.Cast(Of PdfDictionary).Single().Elements.GetName("/Subtype"))
-        ' Field [72 120 300 180]: the image is as wide as the field, at its left edge, its middle on y = 180.
-        Dim m = Regex.Match(PageContent(page), "228 0 0 ([\d.]+) 72 ([\d.]+) cm /I\d+ Do")
+        ' Field [72 120 772 180] on a landscape page: the image is as wide as the field, at its left edge, its middle on y = 180.
+        Dim m = Regex.Match(PageContent(page), "700 0 0 ([\d.]+) 72 ([\d.]+) cm /I\d+ Do")
         Assert.True(m.Success)
         Assert.Equal(180, Val(m.Groups(2).Value) + Val(m.Groups(1).Value) / 2, 1)
+        f.Close()
+
+        doc = PdfReader.Open(Path.Combine(Repo, "example", "timestamp.pdf"), PdfDocumentOpenMode.Modify)
+        doc.SecuritySettings.OwnerPassword = "Besitzer"
+        pdf = New MemoryStream
+        doc.Save(pdf)
+        f = Open(IniText("1"), pdf.ToArray())
+        Dim readiness = Function() GetType(FormDocumentPDF).GetField("saveReadiness", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
+        Assert.Empty(Ui.Answer(Sub() ClickField(f, Function() CInt(readiness()) <> -1)))
+        Assert.Equal(0, readiness())
         f.Close()
     End Sub
 

@@ -140,7 +140,7 @@ Public Class FormDocumentPDF
             End If
 
             MessageBox.Show(
-                String.Format("Whoops! The application didn't initialize properly!", wholeMessage),
+                String.Format("Whoops! The application didn't initialize properly! {0}", wholeMessage),
                                "Initialize Error",
                                MessageBoxButtons.OK, MessageBoxIcon.Error)
 
@@ -329,6 +329,7 @@ Public Class FormDocumentPDF
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Initialize Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
         End Try
 
         Return True
@@ -454,10 +455,10 @@ Public Class FormDocumentPDF
     End Function
     Dim SignatureObjects As List(Of JObject) = New List(Of JObject)
     ''' <summary>
-    ''' This Async Sub has no Await, so it runs to the end before returning, and ms is already
-    ''' replaced when TimestampDocument reads it.
+    ''' It runs to the end before returning, so ms is already replaced when TimestampDocument reads
+    ''' it, and an error reaches the caller's Catch.
     ''' </summary>
-    Private Async Sub OpenSignFromData(documentInfosJson As JObject)
+    Private Sub OpenSignFromData(documentInfosJson As JObject)
 
         documentBaseInfo = System.Convert.FromBase64String(documentInfosJson.Item("Data").ToString)
 
@@ -466,10 +467,10 @@ Public Class FormDocumentPDF
 
     Dim oldJObject As New JObject
     ''' <summary>
-    ''' This also has no Await, so the signing dialogs and the save into ms finish before the caller
-    ''' sets saveReadiness.
+    ''' The signing dialogs and the save into ms finish before the caller sets saveReadiness, and an
+    ''' error reaches the caller's Catch, which sets it to 0.
     ''' </summary>
-    Private Async Sub TimestampDocument(documentInfosJson As JObject)
+    Private Sub TimestampDocument(documentInfosJson As JObject)
 
 
         saveReadiness = -1
@@ -550,7 +551,10 @@ Public Class FormDocumentPDF
             signForm.ShowDialog()
 
             ' A closed dialog with no bitmap leaves this field and its annotation unchanged.
-            If signForm.mPrintBitmap Is Nothing Then Continue For
+            If signForm.mPrintBitmap Is Nothing Then
+                signForm.Dispose()
+                Continue For
+            End If
 
 
             Dim pdfoneSignateure = signForm.mPrintBitmap
@@ -574,7 +578,7 @@ Public Class FormDocumentPDF
             Dim factor As Double = 1
 
             If importedimage.PointWidth <= annotated.Width Then
-                factor = importedimage.PointWidth / annotated.Width
+                factor = annotated.Width / importedimage.PointWidth
 
                 ' PDF y runs up from the bottom and XGraphics y runs down from the top. The top
                 ' edge is Height - Y1 - Height of the field: a page of 842, Y1 = 100 and a field
@@ -618,6 +622,7 @@ Public Class FormDocumentPDF
             hb.CoreWebView2.ExecuteScriptAsync(sc)
 
             annot = Nothing
+            signForm.Dispose()
             signForm = Nothing
             iniFileinfos = Nothing
             XG_Vorname = Nothing
