@@ -97,10 +97,12 @@ Public Class FormDrawing
             Integer.TryParse(cb_Brush.Text, penWidth)
             ' The width is in image pixels, so the line on screen looks thinner or thicker as the
             ' image is stretched.
-            drawGraphics.DrawLine(New Pen(panelColor.BackColor,
-                            penWidth),
+            Dim linePen As New Pen(panelColor.BackColor,
+                            penWidth)
+            drawGraphics.DrawLine(linePen,
                         lastPoint,
                         New PointF(e.X * scaleX, e.Y * scaleY))
+            linePen.Dispose()
 
             lastPoint = New PointF(e.X * scaleX, e.Y * scaleY)
         End If
@@ -141,8 +143,10 @@ Public Class FormDrawing
             Dim i As Integer
             For i = 0 To strokes.Count - 1
                 Dim path As New GraphicsPath(strokes.Item(i).Path.Points, strokes.Item(i).Path.Types)
-                g.DrawPath(New Pen(strokes.Item(i).PenColor, strokes.Item(i).PenWidth),
+                Dim strokePen As New Pen(strokes.Item(i).PenColor, strokes.Item(i).PenWidth)
+                g.DrawPath(strokePen,
                             path)
+                strokePen.Dispose()
                 path.Dispose()
             Next
             g.Dispose()
@@ -182,8 +186,10 @@ Public Class FormDrawing
                     Exit For
                 End If
                 Dim path As New GraphicsPath(strokes.Item(i).Path.Points, strokes.Item(i).Path.Types)
-                g.DrawPath(New Pen(strokes.Item(i).PenColor, strokes.Item(i).PenWidth),
+                Dim strokePen As New Pen(strokes.Item(i).PenColor, strokes.Item(i).PenWidth)
+                g.DrawPath(strokePen,
                             path)
+                strokePen.Dispose()
                 path.Dispose()
             Next
 
@@ -214,8 +220,10 @@ Public Class FormDrawing
                     Exit For
                 End If
                 Dim path As New GraphicsPath(strokes.Item(i).Path.Points, strokes.Item(i).Path.Types)
-                g.DrawPath(New Pen(strokes.Item(i).PenColor, strokes.Item(i).PenWidth),
+                Dim strokePen As New Pen(strokes.Item(i).PenColor, strokes.Item(i).PenWidth)
+                g.DrawPath(strokePen,
                             path)
+                strokePen.Dispose()
                 path.Dispose()
             Next
 

@@ -37,8 +37,8 @@ Public Class FormListe
         End Function
 
         Public Overrides Function Equals(obj As Object) As Boolean
-            ' Matches only a String equal to Text.
-            Return Text.Equals(obj)
+            ' Matches a String equal to Text, and the item itself.
+            Return Text.Equals(obj) OrElse MyBase.Equals(obj)
         End Function
     End Class
 End Class

@@ -31,7 +31,7 @@ Public Class FormPlzOrt
 
     Private Sub buttonOK_Click(ByVal sender As Object, ByVal e As EventArgs)
 
-        If System.Text.RegularExpressions.Regex.IsMatch(txtBoxPlz.Text.Trim, "^[0-9]+$") AndAlso textBoxOrt.Text.Trim.Length > 0 Then
+        If System.Text.RegularExpressions.Regex.IsMatch(txtBoxPlz.Text.Trim, "^[0-9]{4,5}$") AndAlso textBoxOrt.Text.Trim.Length > 0 Then
             DialogResult = DialogResult.OK
         Else
             MessageBox.Show("Postleitzahl muss eine 4-5 stellige Nummer sein.", "Ungültige Postleitzahl", MessageBoxButtons.OK, MessageBoxIcon.Information)
