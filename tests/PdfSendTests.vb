@@ -45,7 +45,7 @@ Public Class PdfSendTests
     <Fact>
     Public Sub Signieren_SendsUdfDocAndSign_AndCloses()
         Dim port As Integer
-        Dim got = Receive(port, True)
+        Dim got = Receive(port)
         Dim doc = Open(port.ToString)
         Dim tx = doc.controlTextView.textControl1
         Dim field = Function(name As String) tx.ApplicationFields.Cast(Of TXTextControl.ApplicationField).First(Function(f) f.Name = name)

@@ -12,8 +12,8 @@ Imports PdfSharp.Pdf
 Imports PdfSharp.Pdf.IO
 
 Friend Module SendHelpers
-    ''' <summary>The sign server: takes one package on loopback and returns its entries by name (with aes, each checked to be AES-256).</summary>
-    Function Receive(ByRef port As Integer, Optional aes As Boolean = False) As Tasks.Task(Of Dictionary(Of String, Byte()))
+    ''' <summary>The sign server: takes one package on loopback and returns its entries by name, each one with content checked to be AES-256.</summary>
+    Function Receive(ByRef port As Integer) As Tasks.Task(Of Dictionary(Of String, Byte()))
         Dim l As New TcpListener(IPAddress.Loopback, 0)
         l.Start()
         port = CType(l.LocalEndpoint, IPEndPoint).Port
@@ -24,7 +24,7 @@ Friend Module SendHelpers
                                       l.Stop()
                                       ms.Position = 0
                                       For Each e In ZipFile.Read(ms)
-                                          If aes Then Assert.Equal(EncryptionAlgorithm.WinZipAes256, e.Encryption)
+                                          If e.UncompressedSize > 0 Then Assert.Equal(EncryptionAlgorithm.WinZipAes256, e.Encryption)
                                           Dim o As New MemoryStream
                                           e.ExtractWithPassword(o, Global.My.Resources.Resource.pw_zip)
                                           entries(e.FileName) = o.ToArray()

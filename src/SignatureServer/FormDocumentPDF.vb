@@ -917,8 +917,10 @@ Public Class FormDocumentPDF
 
             Dim PkgFile As New ZipFile
             PkgFile.CompressionLevel = Ionic.Zlib.CompressionLevel.BestCompression
-            PkgFile.CompressionMethod = Ionic.Zip.CompressionMethod.BZip2
+            ' Deflate, as DotNetZip cannot read back BZip2 entries encrypted with AES.
+            PkgFile.CompressionMethod = Ionic.Zip.CompressionMethod.Deflate
             PkgFile.Password = "YOUR_PACKAGE_PASSWORD"
+            PkgFile.Encryption = Ionic.Zip.EncryptionAlgorithm.WinZipAes256
 
             ' Entry names UDF, DOC and SIGN. DOC and SIGN are added only when their arrays are not
             ' Nothing.
