@@ -376,7 +376,7 @@ Namespace TXTextControl
                 dst.Fmts(dstPos + i) = src.Fmts(start + i)
             Next
             For Each f In src.Fields.Where(Function(x) x.mStart >= start AndAlso x.mStart + x.mLength <= e).ToList()
-                Dim c = DirectCast(f.CopyOf(), TextField)
+                Dim c = f.CopyOf()
                 c.Owner = dst
                 c.mStart = dstPos + f.mStart - start
                 dst.Fields.Add(c)
