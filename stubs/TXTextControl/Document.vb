@@ -124,15 +124,13 @@ Namespace TXTextControl
 
         ''' <summary>The (last) line that holds the position.</summary>
         Public Function LineOf(pos As Integer) As LineBox
-            Dim lines = GetLayout().Lines
-            Return lines.LastOrDefault(Function(l) l.Start <= pos)
+            Return GetLayout().Lines.LastOrDefault(Function(l) l.Start <= pos)
         End Function
 
         Public Function GetInputPosition() As InputPosition
             Dim pos = Main.Selection.Start
             Dim l = LineOf(pos)
-            Dim lines = GetLayout().Lines
-            Dim lineNo = lines.Where(Function(x) x.Page = l.Page).ToList().IndexOf(l) + 1
+            Dim lineNo = GetLayout().Lines.Where(Function(x) x.Page = l.Page).ToList().IndexOf(l) + 1
             Dim col = Math.Min(pos - l.Start, l.Length)
             Return New InputPosition(pos, l.Page, lineNo, col, New Point(l.Xs(col), (l.Page - 1) * PageHeight + l.Y))
         End Function
