@@ -506,8 +506,7 @@ Namespace TXTextControl
             Dim sel = Selection
             If e.KeyChar = ControlChars.Back Then
                 If sel.Length = 0 AndAlso sel.Start > 0 Then
-                    Dim s = sel.Start - 1
-                    sel.Start = s
+                    sel.Start -= 1
                     sel.Length = 1
                 End If
                 sel.Text = ""
