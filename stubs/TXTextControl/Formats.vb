@@ -342,10 +342,9 @@ Namespace TXTextControl
                         f = New PageNumberField(1, NumberFormat.ArabicNumbers) With {.ShowNumberOfPages = (kind = "pages")}
                         If body = "" Then body = "1"
                     Else
-                        Dim af As New ApplicationField(If(kind = "text", DocumentServer.Fields.FormText.FieldTypeName, DocumentServer.Fields.FormCheckBox.FieldTypeName)) With {
+                        f = New ApplicationField(If(kind = "text", DocumentServer.Fields.FormText.FieldTypeName, DocumentServer.Fields.FormCheckBox.FieldTypeName)) With {
                             .Name = Attr(a, "name"), .ID = CInt(Attr(a, "id", "0")), .HelpText = Attr(a, "help"), .StatusText = Attr(a, "status"),
                             .Checked = Attr(a, "checked") = "1", .Enabled = Attr(a, "enabled") <> "0", .Editable = Attr(a, "editable") <> "0"}
-                        f = af
                     End If
                     f.Owner = part
                     f.mStart = part.Chars.Length
