@@ -1,6 +1,6 @@
 Option Strict On
 
-Friend Class PathHelper
+Partial Friend Class PathHelper
 
         ''' <summary>
         ''' The input is trimmed, and the separator style follows its first character: "/tmp" gives

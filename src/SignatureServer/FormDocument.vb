@@ -572,7 +572,7 @@ Public Class FormDocument
     ''' This handler is wired to the "Konfig" button.
     ''' </summary>
     Private Sub btnKonfiguration_Click(sender As Object, e As EventArgs)
-        PathHelper2.ConfigSignatureWorkflow()
+        PathHelper.ConfigSignatureWorkflow()
     End Sub
 
 #Region "Edit ANNOTATION"

@@ -1,13 +1,13 @@
 Namespace SignatureServer
 Public Class FormEingabe
-    Private state As New PathHelper2.FormState
+    Private state As New PathHelper.FormState
 
     Public Sub New()
         ' Dieser Aufruf ist für den Windows Form-Designer erforderlich.
         InitializeComponent()
 
         ' Fügen Sie Initialisierungen nach dem Aufruf InitializeComponent() hinzu.
-        state.sv()
+        state.ReadKeyboard()
 
         ' The form is not visible yet here, so focus is set again on every activation.
         Tb_Eingabe.Focus()
@@ -50,11 +50,11 @@ Public Class FormEingabe
     End Sub
 
     Private Sub FormEingabe_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
-        state.sx()
+        state.CloseKeyboard()
     End Sub
 
     Private Sub Btn_Clear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        state.sw()
+        state.ShowKeyboard()
         Tb_Eingabe.Focus()
     End Sub
 

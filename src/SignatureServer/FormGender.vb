@@ -1,6 +1,6 @@
 Namespace SignatureServer
 Public Class FormGender
-    Private formHelper As PathHelper2.FormState = New PathHelper2.FormState()
+    Private formHelper As PathHelper.FormState = New PathHelper.FormState()
 
     Public Sub New()
         InitializeComponent()
@@ -55,7 +55,7 @@ Public Class FormGender
     End Sub
 
     Private Sub btn_RefreshPic_Click(sender As Object, e As EventArgs)
-        formHelper.sw()
+        formHelper.ShowKeyboard()
     End Sub
 
     Public Property Caption() As String

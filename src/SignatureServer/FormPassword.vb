@@ -1,10 +1,10 @@
 Namespace SignatureServer
 Public Class FormPassword
-    Private formHelper As PathHelper2.FormState = New PathHelper2.FormState()
+    Private formHelper As PathHelper.FormState = New PathHelper.FormState()
 
     Public Sub New()
         InitializeComponent()
-        formHelper.sw()
+        formHelper.ShowKeyboard()
         textBoxPassword.Focus()
 
         AddHandler Me.Activated, AddressOf BrieffensterInVordergrund
@@ -53,12 +53,12 @@ Public Class FormPassword
     End Sub
 
     Private Sub btn_RefreshPic_Click(sender As Object, e As EventArgs)
-        formHelper.sw()
+        formHelper.ShowKeyboard()
         textBoxPassword.Focus()
     End Sub
 
     Private Sub FormPassword_FormClosed(sender As Object, e As FormClosedEventArgs)
-        formHelper.sx()
+        formHelper.CloseKeyboard()
     End Sub
 
 End Class

@@ -2,11 +2,11 @@ Imports System.Text.RegularExpressions
 
 Namespace SignatureServer
 Public Class FormPlzOrt
-    Private formHelper As PathHelper2.FormState = New PathHelper2.FormState()
+    Private formHelper As PathHelper.FormState = New PathHelper.FormState()
 
     Public Sub New()
         InitializeComponent()
-        formHelper.sv()
+        formHelper.ReadKeyboard()
         txtBoxPlz.Focus()
 
         AddHandler Me.Activated, AddressOf BrieffensterInVordergrund
@@ -66,14 +66,14 @@ Public Class FormPlzOrt
 
 
     Private Sub FormPlzOrt_FormClosed(sender As Object, e As FormClosedEventArgs)
-        formHelper.sx()
+        formHelper.CloseKeyboard()
     End Sub
 
     Private Sub FormPlzOrt_Click(sender As Object, e As EventArgs)
     End Sub
 
     Private Sub btn_RefreshPic_Click(sender As Object, e As EventArgs)
-        formHelper.sw()
+        formHelper.ShowKeyboard()
     End Sub
 
 

@@ -4,7 +4,7 @@ Option Strict On
 ''' The program's settings file (SignatureServer.ini beside the executable) and the on-screen
 ''' keyboard of the text dialogs.
 ''' </summary>
-Friend Class PathHelper2
+Partial Friend Class PathHelper
 
     Private Shared Function SettingsFile() As String
         Return System.IO.Path.Combine(System.IO.Path.GetDirectoryName(Application.ExecutablePath), "SignatureServer.ini")
@@ -27,9 +27,9 @@ Friend Class PathHelper2
     End Sub
 
     ''' <summary>
-    ''' The on-screen keyboard of one dialog: sv() reads and keeps the program, sw() starts it
-    ''' (reading it first where sv() was not called) unless the one it started still runs, sx()
-    ''' ends that one. The program is [Settings] Keyboard of the settings file, osk.exe when the key
+    ''' The on-screen keyboard of one dialog: ReadKeyboard() reads and keeps the program, ShowKeyboard()
+    ''' starts it (reading it first where ReadKeyboard() was not called) unless the one it started
+    ''' still runs, CloseKeyboard() ends that one. The program is [Settings] Keyboard of the settings file, osk.exe when the key
     ''' is absent or empty; when it cannot be started the dialog goes on without it.
     ''' </summary>
     Public Class FormState
@@ -37,13 +37,13 @@ Friend Class PathHelper2
         Private keyboard As Process = Nothing
         Private program As String = Nothing
 
-        Public Sub sv()
+        Public Sub ReadKeyboard()
             program = New Ini.IniFile(SettingsFile()).ReadString("Settings", "Keyboard", "")
             If program = "" Then program = "osk.exe"
         End Sub
 
-        Public Sub sw()
-            If program Is Nothing Then sv()
+        Public Sub ShowKeyboard()
+            If program Is Nothing Then ReadKeyboard()
             If keyboard IsNot Nothing AndAlso Not keyboard.HasExited Then Return
             Try
                 keyboard = Process.Start(New ProcessStartInfo(program) With {.UseShellExecute = False})
@@ -52,7 +52,7 @@ Friend Class PathHelper2
             End Try
         End Sub
 
-        Public Sub sx()
+        Public Sub CloseKeyboard()
             If keyboard IsNot Nothing AndAlso Not keyboard.HasExited Then keyboard.Kill()
             keyboard = Nothing
         End Sub
