@@ -2,6 +2,6 @@
 ''' Both values start empty, and nothing in this module assigns them.
 ''' </summary>
 Friend Module AppConstants
-	Public PrimaryValue As String = ""
-	Public SecondaryValue As String = ""
+	Public CertificatePassword As String = ""
+	Public SignatureKey As String = ""
 End Module

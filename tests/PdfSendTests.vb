@@ -88,7 +88,7 @@ Public Class PdfSendTests
         Assert.Equal({"Signaturprotokoll Max Mustermann", "SignatureServer", "Durchgeführte Signaturen und Zeitstempel"}, {pdf.Info.Title, pdf.Info.Author, pdf.Info.Subject})
         Dim stamp = pdf.Pages(0).Annotations.Cast(Of PdfDictionary).Single(Function(a) a.Elements.GetName("/Subtype") = "/Stamp")
         Assert.Equal(34, stamp.Elements.GetInteger("/F"))
-        Using hmac As New HMACSHA256(Encoding.UTF8.GetBytes(AppConstants.SecondaryValue))
+        Using hmac As New HMACSHA256(Encoding.UTF8.GetBytes(AppConstants.SignatureKey))
             Assert.Equal(Convert.ToBase64String(hmac.ComputeHash(Encoding.UTF8.GetBytes(signature))), stamp.Elements.GetString("/Contents"))
         End Using
         Assert.False(File.Exists(keys))

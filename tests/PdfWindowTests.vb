@@ -162,7 +162,7 @@ Public Class PdfWindowTests
         Assert.Equal(34, stamp.Elements.GetInteger("/F"))
         Dim box = Convert.FromBase64String(stamp.Elements.GetString("/Contents"))
         Using cipher = Aes.Create(), sha = SHA256.Create()
-            cipher.Key = sha.ComputeHash(Encoding.UTF8.GetBytes(AppConstants.SecondaryValue))
+            cipher.Key = sha.ComputeHash(Encoding.UTF8.GetBytes(AppConstants.SignatureKey))
             cipher.IV = box.Take(16).ToArray()
             Assert.Contains("Max Muster", Encoding.UTF8.GetString(cipher.CreateDecryptor().TransformFinalBlock(box, 16, box.Length - 16)))
         End Using

@@ -65,7 +65,7 @@ Friend Module SendHelpers
         Dim cms As New Pkcs.SignedCms(New Pkcs.ContentInfo(pdf.Take(n(1)).Concat(pdf.Skip(n(2)).Take(n(3))).ToArray()), True)
         cms.Decode(pkcs7.Take(4 + pkcs7(2) * 256 + pkcs7(3)).ToArray())
         cms.CheckSignature(True)
-        Assert.Equal(New X509Certificates.X509Certificate2(pfx, AppConstants.PrimaryValue).Thumbprint, cms.SignerInfos(0).Certificate.Thumbprint)
+        Assert.Equal(New X509Certificates.X509Certificate2(pfx, AppConstants.CertificatePassword).Thumbprint, cms.SignerInfos(0).Certificate.Thumbprint)
         Dim copy = pdf.ToArray()
         Encoding.ASCII.GetBytes("<>".PadRight(n(2) - n(1))).CopyTo(copy, n(1))
         Return PdfReader.Open(New MemoryStream(copy), PdfDocumentOpenMode.Import)

@@ -192,7 +192,7 @@ Public Class FormDocument
             pdfInfo.Creator = My.Resources.Resource.system_info_sender
 
             'Sign XML document
-            Dim cert As New X509Certificate2(Me.path_pfx, AppConstants.PrimaryValue, X509KeyStorageFlags.DefaultKeySet)
+            Dim cert As New X509Certificate2(Me.path_pfx, AppConstants.CertificatePassword, X509KeyStorageFlags.DefaultKeySet)
 
             ' Every collected signature adds exactly one hidden stamp annotation to this fresh
             ' document, so a retry never stamps twice. Any failure returns from the whole method
@@ -203,7 +203,7 @@ Public Class FormDocument
                     Dim csp As RSACryptoServiceProvider = CType(cert.PublicKey.Key, RSACryptoServiceProvider)
                     Dim signedXml1 As Byte() = System.Text.Encoding.ASCII.GetBytes(lstDataStamp(i).dataXML)
 
-                    Dim SignXML As String = XmlSigner.Hash(lstDataStamp(i).dataXML, AppConstants.SecondaryValue)
+                    Dim SignXML As String = XmlSigner.Hash(lstDataStamp(i).dataXML, AppConstants.SignatureKey)
 
                     Dim PDFAnnotStamp = New PDFStampAnnot
                     PDFAnnotStamp.Visible = False
@@ -228,7 +228,7 @@ Public Class FormDocument
             Try
                 ' This uses the same PFX file and password as the certificate import above. A
                 ' failure returns without the retry prompt.
-                signature = New PDFSignature(path_pfx, AppConstants.PrimaryValue, My.Resources.Resource.reason_for_signing, My.Resources.Resource.location_of_signing, My.Resources.Resource.legend_of_signing, 1)
+                signature = New PDFSignature(path_pfx, AppConstants.CertificatePassword, My.Resources.Resource.reason_for_signing, My.Resources.Resource.location_of_signing, My.Resources.Resource.legend_of_signing, 1)
                 pdfDocument.AddSignature(signature)
             Catch ex As Exception
                 MessageBox.Show(ex.Message, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -715,7 +715,7 @@ Public Class FormDocumentPDF
             pdfDoc.DocInfo.Subject = "Durchgeführte Signaturen und Zeitstempel"
             pdfDoc.DocInfo.Creator = "Velnotor Signaturserver"
 
-            Dim cert = New System.Security.Cryptography.X509Certificates.X509Certificate2(licFileName, AppConstants.PrimaryValue, System.Security.Cryptography.X509Certificates.X509KeyStorageFlags.DefaultKeySet)
+            Dim cert = New System.Security.Cryptography.X509Certificates.X509Certificate2(licFileName, AppConstants.CertificatePassword, System.Security.Cryptography.X509Certificates.X509KeyStorageFlags.DefaultKeySet)
 
             ' Each signature's XML is encrypted into a hidden, non-viewable stamp annotation. Any
             ' failure returns with nothing sent and the form left open.
@@ -725,7 +725,7 @@ Public Class FormDocumentPDF
                     Dim rsp = CType(cert.PublicKey.Key, System.Security.Cryptography.RSACryptoServiceProvider)
                     Dim dataBin = System.Text.Encoding.ASCII.GetBytes(SignatureDatas(i).dataXML)
 
-                    Dim aes = XmlSigner.Encrypt(SignatureDatas(i).dataXML, AppConstants.SecondaryValue)
+                    Dim aes = XmlSigner.Encrypt(SignatureDatas(i).dataXML, AppConstants.SignatureKey)
 
                     Dim ann = New PDFStampAnnot
                     ann.Visible = False
@@ -745,7 +745,7 @@ Public Class FormDocumentPDF
             Try
                 ' Added after the hidden annotations, so they are already in the document when it
                 ' is signed.
-                Dim newSig = New PDFSignature(licFileName, AppConstants.PrimaryValue, "Signatur", "Ich bin der Abfeuerer",
+                Dim newSig = New PDFSignature(licFileName, AppConstants.CertificatePassword, "Signatur", "Ich bin der Abfeuerer",
                                               "Berlin", 1)
                 pdfDoc.AddSignature(newSig)
 
