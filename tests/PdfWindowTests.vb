@@ -56,7 +56,7 @@ Public Class PdfWindowTests
         Dim f As New FormDocumentPDF With {.infoData = ini, .documentData = If(pdf, File.ReadAllBytes(Path.Combine(Repo, "example", "timestamp.pdf"))),
                                            .RootFolder = Path.Combine(Repo, "src"), .StartSite = Path.Combine(Repo, "src", "Web", "viewer.html")}
         ' The window looks for its certificate beside the running exe, here the test runner.
-        GetType(FormDocumentPDF).GetField("licFileName", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(f, Path.Combine(Bin, "KeyStore", "ValvaLor.pfx"))
+        GetType(FormDocumentPDF).GetField("pfxFileName", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(f, Path.Combine(Bin, "KeyStore", "ValvaLor.pfx"))
         f.Show()
         Pump(Function() Field(f) IsNot Nothing)
         Return f

@@ -13,7 +13,7 @@ Partial Class FormDocumentPDF
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FormDocumentPDF))
         Me.panel1 = New System.Windows.Forms.Panel()
-        Me.hb = New Microsoft.Web.WebView2.WinForms.WebView2()
+        Me.webView = New Microsoft.Web.WebView2.WinForms.WebView2()
         Me.toolStrip2 = New System.Windows.Forms.ToolStrip()
         Me.btnSave = New System.Windows.Forms.ToolStripButton()
         Me.btnPrev = New System.Windows.Forms.ToolStripButton()
@@ -21,32 +21,32 @@ Partial Class FormDocumentPDF
         Me.btnHelp = New System.Windows.Forms.ToolStripButton()
         Me.StatusStrip = New System.Windows.Forms.StatusStrip()
         Me.panel1.SuspendLayout()
-        CType(Me.hb, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.webView, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.toolStrip2.SuspendLayout()
         Me.SuspendLayout()
         '
         'panel1
         '
-        Me.panel1.Controls.Add(Me.hb)
+        Me.panel1.Controls.Add(Me.webView)
         Me.panel1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.panel1.Location = New System.Drawing.Point(0, 54)
         Me.panel1.Name = "panel1"
         Me.panel1.Size = New System.Drawing.Size(844, 523)
         Me.panel1.TabIndex = 7
         '
-        'hb
+        'webView
         '
-        Me.hb.AllowExternalDrop = True
-        Me.hb.BackColor = System.Drawing.Color.White
-        Me.hb.CreationProperties = Nothing
-        Me.hb.DefaultBackgroundColor = System.Drawing.Color.White
-        Me.hb.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.hb.Location = New System.Drawing.Point(0, 0)
-        Me.hb.Name = "hb"
-        Me.hb.Size = New System.Drawing.Size(844, 523)
-        Me.hb.TabIndex = 2
-        Me.hb.ZoomFactor = 1.0R
-        AddHandler Me.hb.WebMessageReceived, New EventHandler(Of Microsoft.Web.WebView2.Core.CoreWebView2WebMessageReceivedEventArgs)(AddressOf Me.OnWebMessageReceived)
+        Me.webView.AllowExternalDrop = True
+        Me.webView.BackColor = System.Drawing.Color.White
+        Me.webView.CreationProperties = Nothing
+        Me.webView.DefaultBackgroundColor = System.Drawing.Color.White
+        Me.webView.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.webView.Location = New System.Drawing.Point(0, 0)
+        Me.webView.Name = "webView"
+        Me.webView.Size = New System.Drawing.Size(844, 523)
+        Me.webView.TabIndex = 2
+        Me.webView.ZoomFactor = 1.0R
+        AddHandler Me.webView.WebMessageReceived, New EventHandler(Of Microsoft.Web.WebView2.Core.CoreWebView2WebMessageReceivedEventArgs)(AddressOf Me.OnWebMessageReceived)
         '
         'toolStrip2
         '
@@ -122,10 +122,10 @@ Partial Class FormDocumentPDF
         Me.Text = "FormDocumentPDF"
         Me.WindowState = System.Windows.Forms.FormWindowState.Maximized
         AddHandler Me.FormClosing, New System.Windows.Forms.FormClosingEventHandler(AddressOf Me.FormDocumentPDF_FormClosing)
-        AddHandler Me.Load, New System.EventHandler(AddressOf Me.Form1_Load)
+        AddHandler Me.Load, New System.EventHandler(AddressOf Me.FormDocumentPDF_Load)
         AddHandler Me.Shown, New System.EventHandler(AddressOf Me.FormDocumentPDF_Shown)
         Me.panel1.ResumeLayout(False)
-        CType(Me.hb, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.webView, System.ComponentModel.ISupportInitialize).EndInit()
         Me.toolStrip2.ResumeLayout(False)
         Me.toolStrip2.PerformLayout()
         Me.ResumeLayout(False)
@@ -139,6 +139,6 @@ Partial Class FormDocumentPDF
     Private btnStamp As System.Windows.Forms.ToolStripButton
     Private btnHelp As System.Windows.Forms.ToolStripButton
     Private StatusStrip As System.Windows.Forms.StatusStrip
-    Private hb As Microsoft.Web.WebView2.WinForms.WebView2
+    Private webView As Microsoft.Web.WebView2.WinForms.WebView2
 End Class
 End Namespace

@@ -18,19 +18,19 @@ Public Class FormDocumentPDF
     End Structure
 
     Public infoData As String
-    Private licFileName As String
+    Private pfxFileName As String
 
     Private domManip As DomManipulationDotnetInterop
     ' Hands the message to that window's WndProc at once, as user32's SendMessage does.
-    Private Shared Function SendMessage(ByVal p0 As IntPtr, ByVal p1 As UInteger, ByVal p2 As Integer,
-                                        ByVal p3 As Integer) As Boolean
-        Dim m = Message.Create(p0, CInt(p1), New IntPtr(p2), New IntPtr(p3))
-        DirectCast(Control.FromHandle(p0), FormDocumentPDF).WndProc(m)
+    Private Shared Function SendMessage(ByVal hWnd As IntPtr, ByVal msg As UInteger, ByVal wParam As Integer,
+                                        ByVal lParam As Integer) As Boolean
+        Dim m = Message.Create(hWnd, CInt(msg), New IntPtr(wParam), New IntPtr(lParam))
+        DirectCast(Control.FromHandle(hWnd), FormDocumentPDF).WndProc(m)
         Return m.Result <> IntPtr.Zero
     End Function
     <DllImport("user32.dll", CharSet:=CharSet.Auto)>
-    Private Shared Function PostMessage(ByVal p0 As IntPtr, ByVal p1 As UInteger, ByVal p2 As Integer,
-                                        ByVal p3 As Integer) As Boolean
+    Private Shared Function PostMessage(ByVal hWnd As IntPtr, ByVal msg As UInteger, ByVal wParam As Integer,
+                                        ByVal lParam As Integer) As Boolean
 
     End Function
     ''' <summary>
@@ -73,7 +73,7 @@ Public Class FormDocumentPDF
         NavigateStartSite = New System.Uri(RootFolder + "\web\viewer.html").AbsoluteUri
 
 
-        licFileName = PathHelper.AddTrailingSeparator(System.IO.Path.GetDirectoryName(Application.ExecutablePath)) + "KeyStore\ValvaLor.pfx"
+        pfxFileName = PathHelper.AddTrailingSeparator(System.IO.Path.GetDirectoryName(Application.ExecutablePath)) + "KeyStore\ValvaLor.pfx"
         ' Set here so it is already in the process environment when OpenViewer creates the
         ' WebView2 environment.
         Environment.SetEnvironmentVariable("WEBVIEW2_PDF_TOOLBAR_ITEMS", "Save,Print,SaveAs,ZoomIn,ZoomOut,Rotate,FitPage,PageLayout,Bookmarks,PageSelector,Search,FullScreen,MoreSettings")
@@ -117,7 +117,7 @@ Public Class FormDocumentPDF
 
     Private Async Sub InitializeWebView()
 
-        Await hb.CoreWebView2.Profile.ClearBrowsingDataAsync()
+        Await webView.CoreWebView2.Profile.ClearBrowsingDataAsync()
 
     End Sub
 
@@ -128,7 +128,7 @@ Public Class FormDocumentPDF
     ''' On success this registers sign.js for every new document, which must happen before
     ''' OpenViewer navigates.
     ''' </summary>
-    Private Sub HbCoreWebView2InitializationCompleted(sender As Object, e As Microsoft.Web.WebView2.Core.CoreWebView2InitializationCompletedEventArgs)
+    Private Sub WebViewCoreWebView2InitializationCompleted(sender As Object, e As Microsoft.Web.WebView2.Core.CoreWebView2InitializationCompletedEventArgs)
 
 
         If e.InitializationException IsNot Nothing Then
@@ -146,17 +146,17 @@ Public Class FormDocumentPDF
 
         Else
 
-            If hb IsNot Nothing AndAlso hb.CoreWebView2 IsNot Nothing Then
+            If webView IsNot Nothing AndAlso webView.CoreWebView2 IsNot Nothing Then
                 Dim signFunction = System.IO.File.ReadAllText(RootFolder + "\Web\sign.js")
-                hb.CoreWebView2.AddScriptToExecuteOnDocumentCreatedAsync(signFunction)
-                hb.CoreWebView2.AddWebResourceRequestedFilter("file://*",
+                webView.CoreWebView2.AddScriptToExecuteOnDocumentCreatedAsync(signFunction)
+                webView.CoreWebView2.AddWebResourceRequestedFilter("file://*",
                                                               Microsoft.Web.WebView2.Core.CoreWebView2WebResourceContext.
                                                               All)
                 Dim s As MemoryStream = New MemoryStream(File.ReadAllBytes(StartSite))
 
             End If
 
-            hb.CoreWebView2.Settings.HiddenPdfToolbarItems =
+            webView.CoreWebView2.Settings.HiddenPdfToolbarItems =
                 Microsoft.Web.WebView2.Core.CoreWebView2PdfToolbarItems.Save Or
                 Microsoft.Web.WebView2.Core.CoreWebView2PdfToolbarItems.Print Or
                 Microsoft.Web.WebView2.Core.CoreWebView2PdfToolbarItems.SaveAs Or
@@ -179,25 +179,25 @@ Public Class FormDocumentPDF
             bDebug = False
 
 
-            hb.CoreWebView2.Settings.AreDefaultContextMenusEnabled = bDebug
-            hb.CoreWebView2.Settings.AreDefaultScriptDialogsEnabled = bDebug
-            hb.CoreWebView2.Settings.IsWebMessageEnabled = True
-            hb.CoreWebView2.Settings.IsStatusBarEnabled = bDebug
-            hb.CoreWebView2.Settings.AreDefaultContextMenusEnabled = bDebug
-            hb.CoreWebView2.Settings.AreHostObjectsAllowed = bDebug
-            hb.CoreWebView2.Settings.IsZoomControlEnabled = bDebug
-            hb.CoreWebView2.Settings.IsBuiltInErrorPageEnabled = bDebug
-            hb.CoreWebView2.Settings.AreDevToolsEnabled = bDebug
-            hb.CoreWebView2.Settings.IsScriptEnabled = True
-            hb.CoreWebView2.Settings.AreBrowserAcceleratorKeysEnabled = bDebug
-            hb.CoreWebView2.Settings.IsStatusBarEnabled = bDebug
+            webView.CoreWebView2.Settings.AreDefaultContextMenusEnabled = bDebug
+            webView.CoreWebView2.Settings.AreDefaultScriptDialogsEnabled = bDebug
+            webView.CoreWebView2.Settings.IsWebMessageEnabled = True
+            webView.CoreWebView2.Settings.IsStatusBarEnabled = bDebug
+            webView.CoreWebView2.Settings.AreDefaultContextMenusEnabled = bDebug
+            webView.CoreWebView2.Settings.AreHostObjectsAllowed = bDebug
+            webView.CoreWebView2.Settings.IsZoomControlEnabled = bDebug
+            webView.CoreWebView2.Settings.IsBuiltInErrorPageEnabled = bDebug
+            webView.CoreWebView2.Settings.AreDevToolsEnabled = bDebug
+            webView.CoreWebView2.Settings.IsScriptEnabled = True
+            webView.CoreWebView2.Settings.AreBrowserAcceleratorKeysEnabled = bDebug
+            webView.CoreWebView2.Settings.IsStatusBarEnabled = bDebug
 
-            If bDebug Then hb.CoreWebView2.OpenDevToolsWindow()
+            If bDebug Then webView.CoreWebView2.OpenDevToolsWindow()
 
             ' Closes the download dialog as soon as it opens.
-            AddHandler hb.CoreWebView2.IsDefaultDownloadDialogOpenChanged, AddressOf OpenDefaultDownloadDialog
+            AddHandler webView.CoreWebView2.IsDefaultDownloadDialogOpenChanged, AddressOf OpenDefaultDownloadDialog
 
-            AddHandler hb.CoreWebView2.ScriptDialogOpening, AddressOf hbCoreWebView2ScriptDialogOpening
+            AddHandler webView.CoreWebView2.ScriptDialogOpening, AddressOf WebViewCoreWebView2ScriptDialogOpening
 
             domManip = New DomManipulationDotnetInterop()
 
@@ -211,11 +211,11 @@ Public Class FormDocumentPDF
 
     Private Sub OpenDefaultDownloadDialog(sender As Object, e As Object)
 
-        Dim IsDefaultDownloadDialogOpen As Boolean = hb.CoreWebView2.IsDefaultDownloadDialogOpen
+        Dim IsDefaultDownloadDialogOpen As Boolean = webView.CoreWebView2.IsDefaultDownloadDialogOpen
 
         If Not IsDefaultDownloadDialogOpen Then Return
 
-        hb.CoreWebView2.CloseDefaultDownloadDialog()
+        webView.CoreWebView2.CloseDefaultDownloadDialog()
 
     End Sub
 
@@ -224,12 +224,12 @@ Public Class FormDocumentPDF
     ''' Default script dialogs are off unless bDebug is set, so alerts and prompts surface here as a
     ''' message box.
     ''' </summary>
-    Private Sub hbCoreWebView2ScriptDialogOpening(sender As Object, e As Microsoft.Web.WebView2.Core.CoreWebView2ScriptDialogOpeningEventArgs)
+    Private Sub WebViewCoreWebView2ScriptDialogOpening(sender As Object, e As Microsoft.Web.WebView2.Core.CoreWebView2ScriptDialogOpeningEventArgs)
         Dim message As String = String.Format("Message: {0}, Type: {1}, Text: {2}, Response: {3}, URI: {4}", e.DefaultText, e.Kind.ToString(), e.Message, e.ResultText, e.Uri)
         MessageBox.Show(message)
     End Sub
 
-    Private Sub HbCoreWebView2NavigationCompleted(sender As Object, e As Microsoft.Web.WebView2.Core.CoreWebView2NavigationCompletedEventArgs)
+    Private Sub WebViewCoreWebView2NavigationCompleted(sender As Object, e As Microsoft.Web.WebView2.Core.CoreWebView2NavigationCompletedEventArgs)
 
         ' Also raised when navigation fails, so the wait in OpenViewer always ends.
         navigationReadiness = False
@@ -246,9 +246,9 @@ Public Class FormDocumentPDF
             ' The returned task is not awaited. Completion is seen only through
             ' coreWebInitReadiness, which the handler added below sets while DoEvents pumps
             ' messages.
-            hb.EnsureCoreWebView2Async(receivedEnv)
+            webView.EnsureCoreWebView2Async(receivedEnv)
 
-            AddHandler hb.CoreWebView2InitializationCompleted, AddressOf HbCoreWebView2InitializationCompleted
+            AddHandler webView.CoreWebView2InitializationCompleted, AddressOf WebViewCoreWebView2InitializationCompleted
 
             While Not coreWebInitReadiness
 
@@ -256,12 +256,12 @@ Public Class FormDocumentPDF
 
             End While
             ' Attached only now because CoreWebView2 is Nothing until initialization completes.
-            AddHandler hb.CoreWebView2.NavigationCompleted, AddressOf HbCoreWebView2NavigationCompleted
+            AddHandler webView.CoreWebView2.NavigationCompleted, AddressOf WebViewCoreWebView2NavigationCompleted
 
             ' Set right before Navigate so a completion from an earlier navigation cannot end the
             ' wait.
             navigationReadiness = True
-            hb.CoreWebView2.Navigate(NavigateStartSite)
+            webView.CoreWebView2.Navigate(NavigateStartSite)
 
             While navigationReadiness
 
@@ -287,12 +287,12 @@ Public Class FormDocumentPDF
     Public Function CloseViewer() As Boolean
 
         Try
-            hb.Dispose()
+            webView.Dispose()
 
             Return True
         Catch ex As Exception
 
-            Dim mb = MessageBox.Show(ex.Message, "Initialize Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.Message, "Initialize Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
             Return False
 
@@ -302,7 +302,7 @@ Public Class FormDocumentPDF
 
     Public Function CloseDocument() As Boolean
 
-        Dim task As Task(Of String) = hb.ExecuteScriptAsync("signer.sign()")
+        Dim task As Task(Of String) = webView.ExecuteScriptAsync("signer.sign()")
 
         Do While task.Status <> TaskStatus.RanToCompletion
             Application.DoEvents()
@@ -323,9 +323,9 @@ Public Class FormDocumentPDF
             ' quotes of a JavaScript string without escaping.
             sc = sc.Replace("{Data}", """" & b64 & """")
 
-            hb.ExecuteScriptAsync(sc)
+            webView.ExecuteScriptAsync(sc)
 
-            hb.ExecuteScriptAsync("signer.start()")
+            webView.ExecuteScriptAsync("signer.start()")
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Initialize Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -416,9 +416,8 @@ Public Class FormDocumentPDF
 
                             SignatureObjects.Add(jsonMessage)
 
-                            ' 1224 equals &H4C8, the value of WM_CHECK_DATA, so SendMessage runs
-                            ' OpenSign through WndProc before it returns.
-                            SendMessage(Me.Handle, 1224, 0, 0)
+                            ' SendMessage runs OpenSign through WndProc before it returns.
+                            SendMessage(Me.Handle, WM_CHECK_DATA, 0, 0)
                         End If
 
                 End Select
@@ -444,7 +443,7 @@ Public Class FormDocumentPDF
 
         documentInfos = File.ReadAllText(RootFolder + "\Web\DocumentInfos.js")
 
-        Dim task = hb.ExecuteScriptAsync(documentInfos)
+        Dim task = webView.ExecuteScriptAsync(documentInfos)
 
         Do While task.Status <> TaskStatus.RanToCompletion
             Application.DoEvents()
@@ -557,10 +556,10 @@ Public Class FormDocumentPDF
             End If
 
 
-            Dim pdfoneSignateure = signForm.mPrintBitmap
+            Dim signatureBitmap = signForm.mPrintBitmap
 
 
-            Dim tbm = FormSign.MakeTransparent(pdfoneSignateure)
+            Dim tbm = FormSign.MakeTransparent(signatureBitmap)
 
             Dim imageStream As New System.IO.MemoryStream
             tbm.Save(imageStream, System.Drawing.Imaging.ImageFormat.Png)
@@ -596,9 +595,6 @@ Public Class FormDocumentPDF
             rect.Location = New PdfSharp.Drawing.XPoint(rect.Location.X, rect.Location.Y - rect.Height / 2)
 
 
-            Dim xbrush = New PdfSharp.Drawing.XSolidBrush(
-                PdfSharp.Drawing.XColor.FromArgb(216, 255, 255, 255))
-
             GFX.DrawImage(importedimage, rect)
 
             GFX.Restore(gState)
@@ -619,7 +615,7 @@ Public Class FormDocumentPDF
 
             Dim sc As String = System.IO.File.ReadAllText(RootFolder + "\Web\loadDocument.js")
             sc = sc.Replace("{Data}", """" & b64 & """")
-            hb.CoreWebView2.ExecuteScriptAsync(sc)
+            webView.CoreWebView2.ExecuteScriptAsync(sc)
 
             annot = Nothing
             signForm.Dispose()
@@ -629,7 +625,7 @@ Public Class FormDocumentPDF
             XG_Nachname = Nothing
             signerName = Nothing
             signerFromData = Nothing
-            pdfoneSignateure = Nothing
+            signatureBitmap = Nothing
             tbm = Nothing
             imageStream = Nothing
             GFX = Nothing
@@ -637,7 +633,6 @@ Public Class FormDocumentPDF
             importedimage = Nothing
             rect = Nothing
             factor = Nothing
-            xbrush = Nothing
             b64 = Nothing
             sc = Nothing
             Exit For
@@ -715,7 +710,7 @@ Public Class FormDocumentPDF
             pdfDoc.DocInfo.Subject = "Durchgeführte Signaturen und Zeitstempel"
             pdfDoc.DocInfo.Creator = "Velnotor Signaturserver"
 
-            Dim cert = New System.Security.Cryptography.X509Certificates.X509Certificate2(licFileName, AppConstants.CertificatePassword, System.Security.Cryptography.X509Certificates.X509KeyStorageFlags.DefaultKeySet)
+            Dim cert = New System.Security.Cryptography.X509Certificates.X509Certificate2(pfxFileName, AppConstants.CertificatePassword, System.Security.Cryptography.X509Certificates.X509KeyStorageFlags.DefaultKeySet)
 
             ' Each signature's XML is encrypted into a hidden, non-viewable stamp annotation. Any
             ' failure returns with nothing sent and the form left open.
@@ -723,7 +718,6 @@ Public Class FormDocumentPDF
                 Try
 
                     Dim rsp = CType(cert.PublicKey.Key, System.Security.Cryptography.RSACryptoServiceProvider)
-                    Dim dataBin = System.Text.Encoding.ASCII.GetBytes(SignatureDatas(i).dataXML)
 
                     Dim aes = XmlSigner.Encrypt(SignatureDatas(i).dataXML, AppConstants.SignatureKey)
 
@@ -745,7 +739,7 @@ Public Class FormDocumentPDF
             Try
                 ' Added after the hidden annotations, so they are already in the document when it
                 ' is signed.
-                Dim newSig = New PDFSignature(licFileName, AppConstants.CertificatePassword, "Signatur", "Ich bin der Abfeuerer",
+                Dim newSig = New PDFSignature(pfxFileName, AppConstants.CertificatePassword, "Signatur", "Ich bin der Abfeuerer",
                                               "Berlin", 1)
                 pdfDoc.AddSignature(newSig)
 
@@ -884,27 +878,27 @@ Public Class FormDocumentPDF
         frm.Show()
 
         frm.Update()
-        Dim tcpClix As System.Net.Sockets.TcpClient = Nothing
+        Dim client As System.Net.Sockets.TcpClient = Nothing
 
         If UseIPv6 Then
-            tcpClix = New System.Net.Sockets.TcpClient(System.Net.Sockets.AddressFamily.InterNetworkV6)
+            client = New System.Net.Sockets.TcpClient(System.Net.Sockets.AddressFamily.InterNetworkV6)
 
         Else
-            tcpClix = New System.Net.Sockets.TcpClient(System.Net.Sockets.AddressFamily.InterNetwork)
+            client = New System.Net.Sockets.TcpClient(System.Net.Sockets.AddressFamily.InterNetwork)
 
         End If
 
         Try
             ' SendTimeout is in milliseconds. Nothing converts to 0, meaning no timeout; an empty
             ' or non-numeric string throws, and Send returns False.
-            tcpClix.SendTimeout = Convert.ToInt32(strTimeout)
+            client.SendTimeout = Convert.ToInt32(strTimeout)
             Dim IPHostEntrys As IPHostEntry = System.Net.Dns.GetHostEntry(Host)
 
-            tcpClix.Connect(IPHostEntrys.AddressList, Port)
-            tcpClix.SendBufferSize = 2048
+            client.Connect(IPHostEntrys.AddressList, Port)
+            client.SendBufferSize = 2048
 
 
-            Dim netStream As Net.Sockets.NetworkStream = tcpClix.GetStream()
+            Dim netStream As Net.Sockets.NetworkStream = client.GetStream()
 
 
             Dim utf8 As UTF8Encoding = New UTF8Encoding()
@@ -959,7 +953,7 @@ Public Class FormDocumentPDF
     ''' Runs on Load, before Shown, so the viewer is ready when FormDocumentPDF_Shown calls
     ''' OpenDocument.
     ''' </summary>
-    Private Sub Form1_Load(sender As Object, e As EventArgs)
+    Private Sub FormDocumentPDF_Load(sender As Object, e As EventArgs)
 
         OpenViewer()
 
@@ -974,7 +968,7 @@ Public Class FormDocumentPDF
 
     Private Sub FormDocumentPDF_Shown(sender As Object, e As EventArgs)
 
-        Dim openRes As Boolean = OpenDocument(documentData)
+        OpenDocument(documentData)
 
     End Sub
 
