@@ -44,7 +44,7 @@ Public Class FormDocument
         controlTextView.Parent = Panel1
         controlTextView.Dock = DockStyle.Fill
         ' Each signature the control reports is collected for stamping when the document is sent.
-        controlTextView.OnSignature = New ControlTextView.DelegateOnSignature(AddressOf FreHand)
+        controlTextView.OnSignature = New ControlTextView.DelegateOnSignature(AddressOf AddSignature)
 
         ' Pfad PFX-Zertifikat festlegen
         path_pfx = PathHelper.AddTrailingSeparator(Path.GetDirectoryName(Application.ExecutablePath)) + My.Resources.Resource.zertifikat_pfx
@@ -55,7 +55,7 @@ Public Class FormDocument
     ''' </summary>
     ''' <param name="dataXML"></param>
     ''' <param name="signatureImage"></param>
-    Private Sub FreHand(ByVal dataXML As String, ByVal signatureImage As Image)
+    Private Sub AddSignature(ByVal dataXML As String, ByVal signatureImage As Image)
         Dim data As New SignatureData
         data.dataXML = dataXML
         ' The list keeps its own clone, independent of the caller's image.
@@ -85,12 +85,12 @@ Public Class FormDocument
                 .ClearFormTextApplicationFields()
             End With
 
-            Dim strstream As New MemoryStream
-            controlTextView.xmlDocument.Save(strstream)
+            Dim xmlStream As New MemoryStream
+            controlTextView.xmlDocument.Save(xmlStream)
 
-            strstream.Position = 0
-            Dim array As Byte() = strstream.ToArray
-            strstream.Dispose()
+            xmlStream.Position = 0
+            Dim xmlData As Byte() = xmlStream.ToArray
+            xmlStream.Dispose()
 
             Dim strData As String = Me.infoData + My.Resources.Resource.resource_file
             Dim iniDaten As New Ini.IniFile
@@ -201,7 +201,6 @@ Public Class FormDocument
 
                 Try
                     Dim csp As RSACryptoServiceProvider = CType(cert.PublicKey.Key, RSACryptoServiceProvider)
-                    Dim signedXml1 As Byte() = System.Text.Encoding.ASCII.GetBytes(lstDataStamp(i).dataXML)
 
                     Dim SignXML As String = XmlSigner.Hash(lstDataStamp(i).dataXML, AppConstants.SignatureKey)
 
@@ -254,21 +253,20 @@ Public Class FormDocument
             ' keys in one section. Two checkboxes followed by three texts give keys 0 to 4.
             Dim anzCheckboxen As Integer = 0
 
-            For Each dataTextCheckbox2 As String In controlTextView.GetCheckboxText()
-                Dim textCheck As String = Me.controlTextView.GetBemerkungText(dataTextCheckbox2).Trim
+            For Each checkboxName As String In controlTextView.GetCheckboxText()
+                Dim textCheck As String = Me.controlTextView.GetBemerkungText(checkboxName).Trim
                 ' A non-empty remark is appended as "Name: remark". A blank remark leaves just the
                 ' checkbox name.
                 If textCheck <> "" Then
-                    textCheck = dataTextCheckbox2 + ": " + textCheck
+                    textCheck = checkboxName + ": " + textCheck
                 Else
-                    textCheck = dataTextCheckbox2
+                    textCheck = checkboxName
                 End If
 
-                Dim datastring As String = textCheck
                 ' Each character is narrowed to one byte of code page 1252 (Latin-1 with the euro
                 ' sign and typographic quotes). "Ja" gives bytes 4A 61 and is stored as "SmE=". A
                 ' character the code page lacks becomes "?".
-                Dim ChArray() As Char = datastring.ToCharArray
+                Dim ChArray() As Char = textCheck.ToCharArray
                 Dim binArray(ChArray.Length - 1) As Byte
 
                 For f As Integer = 0 To ChArray.Length - 1
@@ -293,13 +291,13 @@ Public Class FormDocument
             ' question.
             If (MessageHost <> "" AndAlso MessagePort <> "") Then
 
-                Dim int As Integer = 0
-                If (Integer.TryParse(MessagePort, int)) Then
+                Dim port As Integer = 0
+                If (Integer.TryParse(MessagePort, port)) Then
 
                     ' MessageReceiver goes into Send's strTimeout parameter, where it becomes the
                     ' socket SendTimeout in milliseconds. A value that is not an integer makes
                     ' Convert.ToInt32 throw, so Send shows the error and returns False.
-                    If (Send(MessageHost, int, MessageReceiver, MessageUseIPv6, iniOut.Text, PDFBinary, array)) Then
+                    If (Send(MessageHost, port, MessageReceiver, MessageUseIPv6, iniOut.Text, PDFBinary, xmlData)) Then
                         MessageBox.Show(
                             My.Resources.Resource.message_success,
                             My.Resources.Resource.caption_operation_success,
@@ -428,11 +426,11 @@ Public Class FormDocument
 
         If MessageHost <> "" AndAlso MessagePort <> "" Then
 
-            Dim int As Integer = 0
-            If (Integer.TryParse(MessagePort, int)) Then
+            Dim port As Integer = 0
+            If (Integer.TryParse(MessagePort, port)) Then
                 ' The result is ignored, so the form closes even when the notification fails. Only
                 ' an unparsable port keeps it open.
-                Send(MessageHost, int, MessageReceiver, UseIPv6, input.Text, Nothing, Nothing)
+                Send(MessageHost, port, MessageReceiver, UseIPv6, input.Text, Nothing, Nothing)
             Else
                 MessageBox.Show(My.Resources.Resource.message_can_not_port +
                                 MessagePort,
@@ -475,13 +473,13 @@ Public Class FormDocument
         Try
             client.SendTimeout = System.Convert.ToInt32(strTimeout)
 
-            Dim host2 As IPHostEntry = Dns.GetHostEntry(Host)
+            Dim hostEntry As IPHostEntry = Dns.GetHostEntry(Host)
 
             Dim adrList As New List(Of IPAddress)
 
             ' Only the first address of the requested family is kept. If the host has none, the
             ' list is empty, Connect throws and Send returns False.
-            For Each a In host2.AddressList
+            For Each a In hostEntry.AddressList
                 If UseIPv6 AndAlso
                     a.AddressFamily = AddressFamily.InterNetworkV6 Then
                     adrList.Add(a)
@@ -505,32 +503,32 @@ Public Class FormDocument
             ' A trailing zero byte terminates the text. "A=1" becomes 4 bytes: 41 3D 31 00.
             output = FormDocument.Combine(output, outzero)
 
-            Dim zipZip As New ZipFile
-            zipZip.CompressionLevel = Zlib.CompressionLevel.BestCompression
+            Dim zip As New ZipFile
+            zip.CompressionLevel = Zlib.CompressionLevel.BestCompression
             ' Deflate, as DotNetZip cannot read back BZip2 entries encrypted with AES.
-            zipZip.CompressionMethod =
+            zip.CompressionMethod =
                 CompressionMethod.Deflate
 
-            zipZip.Password = My.Resources.Resource.pw_zip
-            zipZip.Encryption = EncryptionAlgorithm.WinZipAes256
+            zip.Password = My.Resources.Resource.pw_zip
+            zip.Encryption = EncryptionAlgorithm.WinZipAes256
 
-            zipZip.AddEntry(My.Resources.Resource.dataInfo_txt, output)
+            zip.AddEntry(My.Resources.Resource.dataInfo_txt, output)
             ' The PDF and XML entries are omitted when Nothing is passed, as on cancel, leaving
             ' only the text entry.
             If PDFBinary IsNot Nothing Then
-                zipZip.AddEntry(My.Resources.Resource.pdfdocument_pdf, PDFBinary)
+                zip.AddEntry(My.Resources.Resource.pdfdocument_pdf, PDFBinary)
             End If
 
             If XmlDoc IsNot Nothing Then
-                zipZip.AddEntry(My.Resources.Resource.document_xml, XmlDoc)
+                zip.AddEntry(My.Resources.Resource.document_xml, XmlDoc)
             End If
 
             ' The whole archive is built in memory and written in one call, so its length must fit
             ' in an Integer.
             Dim s As New MemoryStream
-            zipZip.Save(s)
+            zip.Save(s)
 
-            zipZip.Dispose()
+            zip.Dispose()
 
             s.Position = 0
 
