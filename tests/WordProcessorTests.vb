@@ -136,7 +136,7 @@ Public Class WordProcessorTests
         Assert.Equal(9638 \ 3 * 3, tx.Tables.GetItem().Cells.GetItem().Width)
         v.Document_TabelleZellenSpalten()
         Assert.Equal({3, 3, 3, 3}, rows())
-        v.Document_TabelleAuswaehlen_Unterhalb()
+        v.Document_TabelleSpalten_Unterhalb()
         Assert.Equal({3, 3, 3, 3}, rows())
         Assert.Equal(2, System.Text.RegularExpressions.Regex.Matches(TxOf(tx), "\[\[table").Count)
         v.Document_TabelleLoeschen_Spalte()

@@ -120,7 +120,7 @@ Partial Class ControlTextView
     Me.textControl1.UserNames = Nothing
     Me.textControl1.ViewMode = TXTextControl.ViewMode.Normal
     AddHandler Me.textControl1.PageChanged, AddressOf Me.ControlTextView_PageChanged
-    AddHandler Me.textControl1.Changed, AddressOf Me.RaisePageChanged
+    AddHandler Me.textControl1.Changed, AddressOf Me.ControlTextView_Changed
     AddHandler Me.textControl1.VScroll, AddressOf Me.ControlTextView_VScroll
     AddHandler Me.textControl1.TextFieldClicked, AddressOf Me.textControl1_TextFieldClicked
     AddHandler Me.textControl1.ImageClicked, AddressOf Me.textControl1_ImageClicked

@@ -575,7 +575,7 @@ Public Class ControlTextView
 
 #Region "Page"
 
-  Private Sub RaisePageChanged(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub ControlTextView_Changed(ByVal sender As Object, ByVal e As EventArgs)
     mDocumentChanged = True
     If Not OnChanged Is Nothing Then
       OnChanged.Invoke(sender, e)
@@ -846,14 +846,14 @@ Public Class ControlTextView
             If ff.Text = ResourceStrings.LookupString(19145) Then
               eingabeForm.EingabeText = ""
             Else
-              eingabeForm.EingabeText = CStr(ff.Text).Replace(ResourceStrings.LookupString(19841), CType("", String))
+              eingabeForm.EingabeText = ff.Text.Replace(ResourceStrings.LookupString(19841), "")
             End If
           End If
 
           If eingabeForm.ShowDialog(Me) = DialogResult.OK Then
             ' Blank or whitespace-only input leaves the field as it was, so this dialog never
             ' empties a field.
-            If CStr(eingabeForm.EingabeText).Trim <> "" Then
+            If eingabeForm.EingabeText.Trim <> "" Then
               ff.Text = eingabeForm.EingabeText
             End If
 
@@ -1607,27 +1607,27 @@ Public Class ControlTextView
   End Sub
 
   Public Sub Document_TabelleLoeschen_Spalte()
-    Dim Index As TXTextControl.Table = textControl1.Tables.GetItem()
-    If Index Is Nothing Then
+    Dim t As TXTextControl.Table = textControl1.Tables.GetItem()
+    If t Is Nothing Then
       Exit Sub
     End If
-    Index.Columns.Remove()
+    t.Columns.Remove()
   End Sub
 
   Public Sub Document_TabelleLoeschen_Zeile()
-    Dim Index As TXTextControl.Table = textControl1.Tables.GetItem()
-    If Index Is Nothing Then
+    Dim t As TXTextControl.Table = textControl1.Tables.GetItem()
+    If t Is Nothing Then
       Exit Sub
     End If
-    Index.Rows.Remove()
+    t.Rows.Remove()
   End Sub
 
   Public Sub Document_TabelleLoeschen_Zelle()
-    Dim Index As TXTextControl.Table = textControl1.Tables.GetItem()
-    If Index Is Nothing Then
+    Dim t As TXTextControl.Table = textControl1.Tables.GetItem()
+    If t Is Nothing Then
       Exit Sub
     End If
-    Index.Cells.Remove()
+    t.Cells.Remove()
   End Sub
 
 #End Region
@@ -1635,36 +1635,36 @@ Public Class ControlTextView
 #Region "Auswählen"
 
   Public Sub Document_TabelleAuswaehlen_Tabelle()
-    Dim Index As TXTextControl.Table = textControl1.Tables.GetItem()
-    If Index Is Nothing = False Then
-      Index.Select()
+    Dim t As TXTextControl.Table = textControl1.Tables.GetItem()
+    If t Is Nothing = False Then
+      t.Select()
     Else
       Exit Sub
     End If
   End Sub
 
   Public Sub Document_TabelleAuswaehlen_Spalte()
-    Dim Index As TXTextControl.Table = textControl1.Tables.GetItem()
-    If Index Is Nothing = False Then
-      Index.Columns.GetItem().Select()
+    Dim t As TXTextControl.Table = textControl1.Tables.GetItem()
+    If t Is Nothing = False Then
+      t.Columns.GetItem().Select()
     Else
       Exit Sub
     End If
   End Sub
 
   Public Sub Document_TabelleAuswaehlen_Zeile()
-    Dim Index As TXTextControl.Table = textControl1.Tables.GetItem()
-    If Index Is Nothing = False Then
-      Index.Rows.GetItem().Select()
+    Dim t As TXTextControl.Table = textControl1.Tables.GetItem()
+    If t Is Nothing = False Then
+      t.Rows.GetItem().Select()
     Else
       Exit Sub
     End If
   End Sub
 
   Public Sub Document_TabelleAuswaehlen_Zelle()
-    Dim Index As TXTextControl.Table = textControl1.Tables.GetItem()
-    If Index Is Nothing = False Then
-      Index.Cells.GetItem().Select()
+    Dim t As TXTextControl.Table = textControl1.Tables.GetItem()
+    If t Is Nothing = False Then
+      t.Cells.GetItem().Select()
     Else
       Exit Sub
     End If
@@ -1697,7 +1697,7 @@ Public Class ControlTextView
     zt.Split(TXTextControl.TableAddPosition.Before)
 
   End Sub
-  Public Sub Document_TabelleAuswaehlen_Unterhalb()
+  Public Sub Document_TabelleSpalten_Unterhalb()
 
     Dim zt As TXTextControl.Table = textControl1.Tables.GetItem()
     If zt Is Nothing Then
@@ -2150,16 +2150,16 @@ Public Class ControlTextView
     ' The name is wrapped with the same prefix and suffix entries that mark note fields in the
     ' click handler.
     Name = ResourceStrings.LookupString(19127) + Name + ResourceStrings.LookupString(19147)
-    Dim empty_str As String = ""
+    Dim result As String = ""
 
     For Each tf As TXTextControl.ApplicationField In textControl1.ApplicationFields
 
 
       ' True for every field that is not a checkbox, so any text field with a matching name can be
       ' returned.
-      Dim isCheckBox As Boolean = (tf.TypeName <> "TXClasses.Components.FormatComponents.FormCheckBox")
+      Dim isNotCheckBox As Boolean = (tf.TypeName <> "TXClasses.Components.FormatComponents.FormCheckBox")
 
-      If isCheckBox Then
+      If isNotCheckBox Then
 
         Dim ff As New TXTextControl.DocumentServer.Fields.FormText(tf)
 
@@ -2169,10 +2169,10 @@ Public Class ControlTextView
           'return FIRST found text only!!!!
 
           'given by user/patient:
-          empty_str = ff.Text
+          result = ff.Text
 
           ' Only the first match counts; later fields with the same name are ignored.
-          Return empty_str
+          Return result
 
 
         End If
@@ -2181,7 +2181,7 @@ Public Class ControlTextView
     Next
 
     ' With no match the result is "", not Nothing.
-    Return empty_str
+    Return result
 
 
   End Function
@@ -2229,7 +2229,7 @@ Public Class ControlTextView
           If d.ShowDialog() = DialogResult.OK Then
             Dim newBmp As Drawing.Bitmap = d.GetCompleteImage
 
-            Dim newImage As New TXTextControl.Image(CType(newBmp, Image))
+            Dim newImage As New TXTextControl.Image(newBmp)
             ' ID, alignment, scaling and text distances are carried over, so the new image looks
             ' and behaves like the old one and can be clicked again.
             newImage.ID = e.Image.ID
@@ -2324,19 +2324,19 @@ Public Class ControlTextView
         Dim start As Integer = tp.Find(findText_start, 0, TXTextControl.FindOptions.MatchCase)
 
         While start <> -1
-          Dim str_toSearch = findText_start.Length()
+          Dim startMarkerLength = findText_start.Length()
           ' In main text, the saved range begins after the start marker. With the start marker
           ' found at 10 and its length 10, pos is 20.
-          Dim pos As Integer = start + str_toSearch
+          Dim pos As Integer = start + startMarkerLength
           Dim len_str As Integer = tp.Selection.Length
 
           ' Selection.Length after the start-marker Find is used as the marker's length, so the
           ' search for the end marker begins just past the start marker. It then continues from
           ' wherever that end marker is found.
           start = tp.Find(findText_end, start + len_str, TXTextControl.FindOptions.MatchCase)
-          Dim found1 As Boolean = (start <> -1)
+          Dim found As Boolean = (start <> -1)
 
-          If found1 Then
+          If found Then
             'select everything within this text.
             tp.Selection.Start = pos
             ' With pos 20 and the end marker at 50, the length is 50 - 20 = 30, so the end
