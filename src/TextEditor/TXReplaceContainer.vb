@@ -78,7 +78,7 @@ Public Class TXReplaceContainer
     ''' Existing marks are removed first, so repeated calls leave one mark per page instead of
     ''' stacking them.
     ''' </summary>
-    Private Sub RemoveSignatureMark()
+    Private Sub AddSignatureMark()
         RemoveSignatureMark(serverTextControl)
 
         For Each p As Page In serverTextControl.GetPages
@@ -116,8 +116,8 @@ Public Class TXReplaceContainer
         End Using
         Return b
     End Function
-    Private au As Integer = 0
-    Private av As New Ini.IniFile()
+    Private duplikatCount As Integer = 0
+    Private settings As New Ini.IniFile()
     Public serverTextControl As TextControl = Nothing
     Public replaceProgress As ReplaceProgress = Nothing
     Public Sub New()
@@ -127,7 +127,7 @@ Public Class TXReplaceContainer
         ' The ini file sits next to the executable with the extension replaced, so Tool.exe reads
         ' Tool.ini.
         Dim sIniFile As String = System.IO.Path.ChangeExtension(Application.ExecutablePath, "ini")
-        av.LoadFromFile(sIniFile)
+        settings.LoadFromFile(sIniFile)
 
     End Sub
     Protected Overrides Sub Finalize()
@@ -187,8 +187,7 @@ Public Class TXReplaceContainer
                 Try
                     pos = tp.Find(replaceTextParameters.findText, 0, TXTextControl.FindOptions.NoMessageBox)
                 Catch
-                    Dim z As Int32 = replaceTextParameters.findText.Length
-                    MessageBox.Show(z.ToString)
+                    MessageBox.Show(replaceTextParameters.findText.Length.ToString)
                 End Try
                 ' Find selects the match, so each Selection assignment below overwrites exactly
                 ' the token. The next search starts one character after the match start.
@@ -238,10 +237,10 @@ Public Class TXReplaceContainer
                             tp.Selection.Text = replaceTextParameters.newText
                         Case ReplaceTextType.File
                             tp.Selection.Text = replaceTextParameters.newText
-                            ' notLoaded becomes True only after a Load call returns. An unlisted
+                            ' loaded becomes True only after a Load call returns. An unlisted
                             ' extension or a Load that throws leaves it False, and the match is
                             ' then not counted.
-                            Dim notLoaded As Boolean = False
+                            Dim loaded As Boolean = False
                             Try
                                 ' GetExtension keeps the leading dot and the value is lowercased.
                                 ' A resource string only matches if it is lowercase and includes
@@ -250,19 +249,19 @@ Public Class TXReplaceContainer
                                 Select Case ext
                                     Case ResourceStrings.LookupString(17656)
                                         tp.Selection.Load(replaceTextParameters.FileName, StreamType.InternalUnicodeFormat)
-                                        notLoaded = True
+                                        loaded = True
                                     Case ResourceStrings.LookupString(17653)
                                         tp.Selection.Load(replaceTextParameters.FileName, StreamType.WordprocessingML)
-                                        notLoaded = True
+                                        loaded = True
                                     Case ResourceStrings.LookupString(17423)
                                         tp.Selection.Load(replaceTextParameters.FileName, StreamType.PlainAnsiText)
-                                        notLoaded = True
+                                        loaded = True
                                     Case ResourceStrings.LookupString(17416)
                                         tp.Selection.Load(replaceTextParameters.FileName, StreamType.RichTextFormat)
-                                        notLoaded = True
+                                        loaded = True
                                     Case ResourceStrings.LookupString(17413)
                                         tp.Selection.Load(replaceTextParameters.FileName, StreamType.AdobePDF)
-                                        notLoaded = True
+                                        loaded = True
                                 End Select
                             Catch ex As Exception
                                 MessageBox.Show(ex.ToString & vbCrLf & replaceTextParameters.FileName,
@@ -270,7 +269,7 @@ Public Class TXReplaceContainer
                                         MessageBoxButtons.OK,
                                         MessageBoxIcon.Error)
                             End Try
-                            If notLoaded = False Then
+                            If loaded = False Then
                                 ReplaceCount -= 1
                             End If
 
@@ -282,11 +281,11 @@ Public Class TXReplaceContainer
                             ElseIf replaceTextParameters.duplikatPosition = DuplikatPosition.DuplikatText Then
                                 tp.Selection.Text = replaceTextParameters.newText
                                 Dim fd As New TXTextControl.DocumentServer.Fields.FormText
-                                ' au is only ever incremented, so each duplicate-marker field on
-                                ' this instance gets a distinct name, e.g. the third one ends in
-                                ' "3".
-                                Me.au += 1
-                                fd.ApplicationField.Name = ResourceStrings.LookupString(17635) & Me.au.ToString
+                                ' duplikatCount is only ever incremented, so each duplicate-marker
+                                ' field on this instance gets a distinct name, e.g. the third one
+                                ' ends in "3".
+                                Me.duplikatCount += 1
+                                fd.ApplicationField.Name = ResourceStrings.LookupString(17635) & Me.duplikatCount.ToString
                                 fd.ApplicationField.DoubledInputPosition = True
                                 fd.ApplicationField.Deleteable = False
                                 fd.ApplicationField.Editable = False
@@ -371,25 +370,25 @@ Public Class TXReplaceContainer
                             frame.Selection.Text = replaceTextParameters.newText
                         Case ReplaceTextType.File
                             frame.Selection.Text = replaceTextParameters.newText
-                            Dim notLoaded As Boolean = False
+                            Dim loaded As Boolean = False
                             Try
                                 Dim ext As String = IO.Path.GetExtension(replaceTextParameters.FileName).ToLower
                                 Select Case ext
                                     Case ResourceStrings.LookupString(17656)
                                         frame.Selection.Load(replaceTextParameters.FileName, StreamType.InternalUnicodeFormat)
-                                        notLoaded = True
+                                        loaded = True
                                     Case ResourceStrings.LookupString(17653)
                                         frame.Selection.Load(replaceTextParameters.FileName, StreamType.WordprocessingML)
-                                        notLoaded = True
+                                        loaded = True
                                     Case ResourceStrings.LookupString(17423)
                                         frame.Selection.Load(replaceTextParameters.FileName, StreamType.PlainAnsiText)
-                                        notLoaded = True
+                                        loaded = True
                                     Case ResourceStrings.LookupString(17416)
                                         frame.Selection.Load(replaceTextParameters.FileName, StreamType.RichTextFormat)
-                                        notLoaded = True
+                                        loaded = True
                                     Case ResourceStrings.LookupString(17413)
                                         frame.Selection.Load(replaceTextParameters.FileName, StreamType.AdobePDF)
-                                        notLoaded = True
+                                        loaded = True
                                 End Select
                             Catch ex As Exception
                                 MessageBox.Show(ex.ToString & vbCrLf & replaceTextParameters.FileName,
@@ -397,7 +396,7 @@ Public Class TXReplaceContainer
                                        MessageBoxButtons.OK,
                                        MessageBoxIcon.Error)
                             End Try
-                            If notLoaded = False Then
+                            If loaded = False Then
                                 ReplaceCount -= 1
                             End If
                         Case ReplaceTextType.Duplikat
@@ -407,8 +406,8 @@ Public Class TXReplaceContainer
 
                                 frame.Selection.Text = replaceTextParameters.newText
                                 Dim fd As New TXTextControl.DocumentServer.Fields.FormText
-                                Me.au += 1
-                                fd.ApplicationField.Name = ResourceStrings.LookupString(17635) & Me.au.ToString
+                                Me.duplikatCount += 1
+                                fd.ApplicationField.Name = ResourceStrings.LookupString(17635) & Me.duplikatCount.ToString
                                 fd.ApplicationField.DoubledInputPosition = True
                                 fd.ApplicationField.Deleteable = False
                                 fd.ApplicationField.Editable = False
@@ -495,25 +494,25 @@ Public Class TXReplaceContainer
                                         fr.Selection.Text = replaceTextParameters.newText
                                     Case ReplaceTextType.File
                                         fr.Selection.Text = replaceTextParameters.newText
-                                        Dim notLoaded As Boolean = False
+                                        Dim loaded As Boolean = False
                                         Try
                                             Dim ext As String = IO.Path.GetExtension(replaceTextParameters.FileName).ToLower
                                             Select Case ext
                                                 Case ResourceStrings.LookupString(17656)
                                                     fr.Selection.Load(replaceTextParameters.FileName, StreamType.InternalUnicodeFormat)
-                                                    notLoaded = True
+                                                    loaded = True
                                                 Case ResourceStrings.LookupString(17653)
                                                     fr.Selection.Load(replaceTextParameters.FileName, StreamType.WordprocessingML)
-                                                    notLoaded = True
+                                                    loaded = True
                                                 Case ResourceStrings.LookupString(17423)
                                                     fr.Selection.Load(replaceTextParameters.FileName, StreamType.PlainAnsiText)
-                                                    notLoaded = True
+                                                    loaded = True
                                                 Case ResourceStrings.LookupString(17416)
                                                     fr.Selection.Load(replaceTextParameters.FileName, StreamType.RichTextFormat)
-                                                    notLoaded = True
+                                                    loaded = True
                                                 Case ResourceStrings.LookupString(17413)
                                                     fr.Selection.Load(replaceTextParameters.FileName, StreamType.AdobePDF)
-                                                    notLoaded = True
+                                                    loaded = True
                                             End Select
                                         Catch ex As Exception
                                             MessageBox.Show(ex.ToString & vbCrLf & replaceTextParameters.FileName,
@@ -521,7 +520,7 @@ Public Class TXReplaceContainer
                                                    MessageBoxButtons.OK,
                                                    MessageBoxIcon.Error)
                                         End Try
-                                        If notLoaded = False Then
+                                        If loaded = False Then
                                             ReplaceCount -= 1
                                         End If
                                     Case ReplaceTextType.Duplikat
@@ -531,8 +530,8 @@ Public Class TXReplaceContainer
 
                                             fr.Selection.Text = replaceTextParameters.newText
                                             Dim fd As New TXTextControl.DocumentServer.Fields.FormText
-                                            Me.au += 1
-                                            fd.ApplicationField.Name = ResourceStrings.LookupString(17635) & Me.au.ToString
+                                            Me.duplikatCount += 1
+                                            fd.ApplicationField.Name = ResourceStrings.LookupString(17635) & Me.duplikatCount.ToString
                                             fd.ApplicationField.DoubledInputPosition = True
                                             fd.ApplicationField.Deleteable = False
                                             fd.ApplicationField.Editable = False
@@ -610,25 +609,25 @@ Public Class TXReplaceContainer
                                 hf.Selection.Text = replaceTextParameters.newText
                             Case ReplaceTextType.File
                                 hf.Selection.Text = replaceTextParameters.newText
-                                Dim notLoaded As Boolean = False
+                                Dim loaded As Boolean = False
                                 Try
                                     Dim ext As String = IO.Path.GetExtension(replaceTextParameters.FileName).ToLower
                                     Select Case ext
                                         Case ResourceStrings.LookupString(17656)
                                             hf.Selection.Load(replaceTextParameters.FileName, StreamType.InternalUnicodeFormat)
-                                            notLoaded = True
+                                            loaded = True
                                         Case ResourceStrings.LookupString(17653)
                                             hf.Selection.Load(replaceTextParameters.FileName, StreamType.WordprocessingML)
-                                            notLoaded = True
+                                            loaded = True
                                         Case ResourceStrings.LookupString(17423)
                                             hf.Selection.Load(replaceTextParameters.FileName, StreamType.PlainAnsiText)
-                                            notLoaded = True
+                                            loaded = True
                                         Case ResourceStrings.LookupString(17416)
                                             hf.Selection.Load(replaceTextParameters.FileName, StreamType.RichTextFormat)
-                                            notLoaded = True
+                                            loaded = True
                                         Case ResourceStrings.LookupString(17413)
                                             hf.Selection.Load(replaceTextParameters.FileName, StreamType.AdobePDF)
-                                            notLoaded = True
+                                            loaded = True
                                     End Select
                                 Catch ex As Exception
                                     MessageBox.Show(ex.ToString & vbCrLf & replaceTextParameters.FileName,
@@ -636,7 +635,7 @@ Public Class TXReplaceContainer
                                            MessageBoxButtons.OK,
                                            MessageBoxIcon.Error)
                                 End Try
-                                If notLoaded = False Then
+                                If loaded = False Then
                                     ReplaceCount -= 1
                                 End If
                             Case ReplaceTextType.Duplikat
@@ -649,8 +648,8 @@ Public Class TXReplaceContainer
 
                                     hf.Selection.Text = replaceTextParameters.newText
                                     Dim fd As New TXTextControl.DocumentServer.Fields.FormText
-                                    Me.au += 1
-                                    fd.ApplicationField.Name = ResourceStrings.LookupString(17635) & Me.au.ToString
+                                    Me.duplikatCount += 1
+                                    fd.ApplicationField.Name = ResourceStrings.LookupString(17635) & Me.duplikatCount.ToString
                                     fd.ApplicationField.DoubledInputPosition = True
                                     fd.ApplicationField.Deleteable = False
                                     fd.ApplicationField.Editable = False
@@ -1013,8 +1012,7 @@ Public Class TXReplaceContainer
     Public Function SaveSignedPDF(ByVal FileName As String) As Boolean
         ' If PdfData is Nothing, the Length access fails inside the Try, so the call shows the
         ' error and returns False.
-        Dim d As Boolean = ByteArrayToFile(FileName, PdfData)
-        Return d
+        Return ByteArrayToFile(FileName, PdfData)
     End Function
 End Class
 End Namespace
