@@ -15,7 +15,7 @@ Friend Class CertificateGenerator
 	''' Self-signed version 1 certificate: the issuer and subject are the same name, it is signed
 	''' with its own private key, and it is valid until DateTime.MaxValue.
 	''' </summary>
-	Public Function CreateSelfSignedPfx(ByVal action$) As Byte()
+	Public Function CreateSelfSignedPfx(ByVal password As String) As Byte()
 
 		Dim random = New SecureRandom
 		Dim notBefore As DateTime = DateTime.Today
@@ -44,7 +44,7 @@ Friend Class CertificateGenerator
 		certGen.SetSubjectDN(dnName)
 		certGen.SetPublicKey(keyPair.Public)
 
-		certGen.SetSignatureAlgorithm("SHA256With" + "RSA")
+		certGen.SetSignatureAlgorithm("SHA256WithRSA")
 
 		' The certificate is signed with the issuer's private key.
 		Dim cert As X509Certificate = certGen.Generate(keyPair.[Private])
@@ -55,10 +55,10 @@ Friend Class CertificateGenerator
 
 		store.SetKeyEntry(friendlyName, New AsymmetricKeyEntry(keyPair.[Private]), New X509CertificateEntry() {New X509CertificateEntry(cert)})
 
-		Dim s As System.IO.Stream = New System.IO.MemoryStream
-		' action is the PKCS#12 password for the key store.
-		store.Save(s, action.ToCharArray, random)
-		Return CType(s, System.IO.MemoryStream).ToArray
+		Dim s As New System.IO.MemoryStream
+		' The password protects the PKCS#12 key store.
+		store.Save(s, password.ToCharArray, random)
+		Return s.ToArray
 	End Function
 
 	''' <summary>
@@ -68,7 +68,7 @@ Friend Class CertificateGenerator
 	Public Function CreateSignedPfx(
 			ByVal cacert As Org.BouncyCastle.X509.X509Certificate,
 			ByVal cakey As Org.BouncyCastle.Crypto.AsymmetricKeyParameter,
-			action$) As Byte()
+			ByVal password As String) As Byte()
 		Const RSA_KEY_BIT_LENGTH As Int32 = 2048
 		Const RSA_CERT_MASTER_NAME As String = "SignatureServer"
 
@@ -90,7 +90,7 @@ Friend Class CertificateGenerator
 		certGen.SetNotAfter(notAfter)
 		certGen.SetSubjectDN(CN)
 		certGen.SetPublicKey(keypair.Public)
-		certGen.SetSignatureAlgorithm("SHA256With" + "RSA")
+		certGen.SetSignatureAlgorithm("SHA256WithRSA")
 		' All three extensions are marked critical. BasicConstraints(False) means this certificate
 		' cannot issue others.
 		certGen.AddExtension(X509Extensions.AuthorityKeyIdentifier, True,
@@ -104,9 +104,9 @@ Friend Class CertificateGenerator
 		Dim friendlyName As String = BitConverter.ToString(BitConverter.GetBytes(random.NextLong()))
 		store.SetKeyEntry(friendlyName, New AsymmetricKeyEntry(keypair.Private), New X509CertificateEntry() {
 			New X509CertificateEntry(cert)})
-		Dim stream As System.IO.Stream = New System.IO.MemoryStream()
-		store.Save(stream, action.ToCharArray(), random)
-		Return CType(stream, System.IO.MemoryStream).ToArray()
+		Dim stream As New System.IO.MemoryStream()
+		store.Save(stream, password.ToCharArray(), random)
+		Return stream.ToArray()
 	End Function
 	''' <summary>
 	''' Наименование Alg[].Name

@@ -296,7 +296,7 @@ Friend Class DatabaseAccess
                                         ' "scan_<yyyyMMddHHmmss>.pdf". A name without a dot gets
                                         ' ".pdf" after the stamp. Two calls within the same second
                                         ' give the same name.
-                                        If dotPos > -1 Then name = name.Insert(dotPos, "_" & Convert.ToString(DateTime.Now.ToString("yyyyMMddHHmmss"))) Else name = name & "_" & DateTime.Now.ToString("yyyyMMddHHmmss") & ".pdf"
+                                        If dotPos > -1 Then name = name.Insert(dotPos, "_" & DateTime.Now.ToString("yyyyMMddHHmmss")) Else name = name & "_" & DateTime.Now.ToString("yyyyMMddHHmmss") & ".pdf"
                                         TargetFile = basePath & name
                                         ' This path is relative to Archiv\<id>\, without the ".\"
                                         ' used in the other branch.

@@ -103,16 +103,16 @@ Namespace Ini
 		Private Function GetSectionNames() As String()
 			' Schauen wieviele Sections vorhanden sind
 
-			Dim resize(sectionList.Count - 1) As String
+			Dim names(sectionList.Count - 1) As String
 			Dim i As Integer = 0
 			Dim sect As IniSection
 			For Each sect In Me.sectionList
-				resize(i) = sect.Section
+				names(i) = sect.Section
 				i += 1
 			Next
 
 			' Werte an den Aufrufer übergeben
-			Return resize
+			Return names
 		End Function
 
 		''' <summary>
