@@ -1,4 +1,4 @@
-' Tests of the small dialogs (issue 10, items 8-10), each shown modally and answered through Ui:
+' Tests of the small dialogs, each shown modally and answered through Ui:
 ' one test per dialog's job, then its rules. Keys and mouse reach a control through its own
 ' On... method, as a real key press or mouse drag would.
 Imports System.Globalization

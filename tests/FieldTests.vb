@@ -1,4 +1,4 @@
-' The field jobs of the form-document window (issue 8): example/'s document and fields XML opened
+' The field jobs of the form-document window: example/'s document and fields XML opened
 ' as the program's start does, a field clicked through the word-processor stand-in's own mouse
 ' handling, the dialog answered through Ui. One test per job (the signature with a HelpText is
 ' PenTests'), then the rules.
@@ -51,7 +51,7 @@ Public Class FieldTests
         Return Ui.Find(Of ComboBox)(f, "comboBoxSelect")
     End Function
 
-    ' Job 1: the placeholder text opens the box empty; OK with blanks leaves the field, text and
+    ' The placeholder text opens the box empty; OK with blanks leaves the field, text and
     ' Enter set it, and the next click shows it. A note named prefix 19127 + name + suffix 19147
     ' is read back by GetBemerkungText.
     <Fact>
@@ -85,7 +85,7 @@ Public Class FieldTests
         End Using
     End Sub
 
-    ' Job 2 without a HelpText: the signer is "last, first" from the info INI's section 19177.
+    ' Without a HelpText: the signer is "last, first" from the info INI's section 19177.
     <Fact>
     Public Sub SignatureField_SignerFromInfoIni()
         Using doc = Open()
@@ -101,7 +101,7 @@ Public Class FieldTests
         End Using
     End Sub
 
-    ' Job 3: the entry with the default flag preselects by its index; OK writes the chosen text,
+    ' The entry with the default flag preselects by its index; OK writes the chosen text,
     ' the status and the chosen index; the next click preselects that index.
     <Fact>
     Public Sub ListEntry_PreselectsByIndex_OkWritesTextStatusIndex()
@@ -125,7 +125,7 @@ Public Class FieldTests
         End Using
     End Sub
 
-    ' Job 4: FormText shows the first value; OK writes the field and the values' text; the next
+    ' FormText shows the first value; OK writes the field and the values' text; the next
     ' click shows the field's text.
     <Fact>
     Public Sub TextEntry_OkWritesFieldAndValues()
@@ -149,7 +149,7 @@ Public Class FieldTests
         End Using
     End Sub
 
-    ' Job 5: FormPlzOrt shows the values' postcode; OK writes "postcode place" to the field and
+    ' FormPlzOrt shows the values' postcode; OK writes "postcode place" to the field and
     ' the values.
     <Fact>
     Public Sub PostcodeEntry_OkWritesPostcodePlace()
@@ -167,7 +167,7 @@ Public Class FieldTests
         End Using
     End Sub
 
-    ' Job 6: FormGender preselects from the values' "[..=26509]"; its Value is the wrapped form
+    ' FormGender preselects from the values' "[..=26509]"; its Value is the wrapped form
     ' the caller strips and stores, so the field gets the bare choice.
     <Fact>
     Public Sub SalutationEntry_FieldGetsChoice_XmlTheWrappedForm()
@@ -184,7 +184,7 @@ Public Class FieldTests
         End Using
     End Sub
 
-    ' Job 7: FormRecall in the same wrapped form with text 19361; the stored value preselects the
+    ' FormRecall in the same wrapped form with text 19361; the stored value preselects the
     ' next time.
     <Fact>
     Public Sub RecallEntry_FieldGetsChoice_StoredValuePreselects()
@@ -205,7 +205,7 @@ Public Class FieldTests
         End Using
     End Sub
 
-    ' Job 8: FormDatum shows the date of the values' "[19377 description#date]"; OK writes the
+    ' FormDatum shows the date of the values' "[19377 description#date]"; OK writes the
     ' short date to the field and the XML, which the next click shows.
     <Fact>
     Public Sub DateEntry_OkWritesShortDate()
@@ -227,7 +227,7 @@ Public Class FieldTests
         End Using
     End Sub
 
-    ' Job 9: a drawing put in as an image with the field's ID; a click on it reopens the last
+    ' A drawing put in as an image with the field's ID; a click on it reopens the last
     ' drawing and replaces the image (an entry without ID is skipped). The values' Base64 image is
     ' the background.
     <Fact>
@@ -268,7 +268,7 @@ Public Class FieldTests
         End Using
     End Sub
 
-    ' Job 10: a click toggles an enabled checkbox (font info's source file when checked, its label
+    ' A click toggles an enabled checkbox (font info's source file when checked, its label
     ' when not); GetCheckboxText lists the checked ones; a disabled one stays.
     <Fact>
     Public Sub Checkbox_ClickTogglesWhenEnabled()

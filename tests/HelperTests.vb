@@ -1,4 +1,4 @@
-' Tests of the helpers other parts call (issue 10, items 1-7 and 11): one test per job, then
+' Tests of the helpers other parts call: one test per job, then
 ' its rules and error paths. Message boxes are answered through Ui.
 Imports System.Globalization
 Imports System.Text

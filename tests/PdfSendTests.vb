@@ -1,4 +1,4 @@
-' FormDocument's toolbar (issue 5): example/'s document and XML opened as the program's start does,
+' FormDocument's toolbar: example/'s document and XML opened as the program's start does,
 ' a TcpListener on loopback as the sign server, the boxes answered through Ui. "Konfig" is
 ' OwnTests.Konfig_OpensSettingsFile_MessageWhenNoEditorTakesIt.
 Imports System.Net
@@ -38,7 +38,7 @@ Public Class PdfSendTests
         Return Sub() Ui.All(doc).OfType(Of ToolStrip).First().Items(name).PerformClick()
     End Function
 
-    ' Job 1: the signature field signed in FormSign, the checkbox checked with its note (quotes and
+    ' The signature field signed in FormSign, the checkbox checked with its note (quotes and
     ' euro sign: code page 1252), "Beruf" filled in the XML: "Signieren" sends UDF, DOC and SIGN
     ' (AES-256 zip), shows the success message and closes; clearing the note fields starts no
     ' on-screen keyboard.
@@ -95,7 +95,7 @@ Public Class PdfSendTests
         File.Delete(keyboard)
     End Sub
 
-    ' Job 2: "Ende" asks first; No keeps the window, Yes sends UDF only, marked not executed,
+    ' "Ende" asks first; No keeps the window, Yes sends UDF only, marked not executed,
     ' and closes it.
     <Fact>
     Public Sub Ende_NoKeepsWindow_YesSendsUdfOnlyAndCloses()
@@ -113,7 +113,7 @@ Public Class PdfSendTests
                      {u.ReadString("Signature", "IsExecuted", ""), u.ReadString("Subject", "Type", ""), u.ReadString("Computer", "Name", ""), u.ReadString("Signature", "Json", "")})
     End Sub
 
-    ' Job 4: "Drawing" (shown with EnableDrawing) opens FormDrawing on the first image as the
+    ' "Drawing" (shown with EnableDrawing) opens FormDrawing on the first image as the
     ' WordprocessingML export holds it (example's logo, 96 x 32); Abbrechen leaves it, a drawing
     ' and OK replace it at the same place and scaling.
     <Fact>

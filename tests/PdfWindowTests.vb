@@ -82,7 +82,7 @@ Public Class PdfWindowTests
         Return Encoding.ASCII.GetString(page.Contents.CreateSingleContent().Stream.UnfilteredValue)
     End Function
 
-    ' Job 1: Load starts the viewer, Shown hands the PDF over; the page lists its field, no box.
+    ' Load starts the viewer, Shown hands the PDF over; the page lists its field, no box.
     <Fact>
     Public Sub OpenHandsPdfToViewer()
         Dim f As FormDocumentPDF = Nothing
@@ -91,7 +91,7 @@ Public Class PdfWindowTests
         f.Close()
     End Sub
 
-    ' Job 2: a click on the field opens FormSign once with the INI's signer; Abbrechen leaves the
+    ' A click on the field opens FormSign once with the INI's signer; Abbrechen leaves the
     ' field, a signature is drawn over the field's top edge, as wide as the field also when it is
     ' wider than the signature, the field annotation goes (the page's next annotation stays), the
     ' click is remembered and the viewer is reloaded with the stamped PDF. On a PDF with an owner
@@ -136,7 +136,7 @@ Public Class PdfWindowTests
         f.Close()
     End Sub
 
-    ' Job 3: "Signieren" sends UDF (the INI, [Signature] IsExecuted=1, the computer), DOC (the
+    ' "Signieren" sends UDF (the INI, [Signature] IsExecuted=1, the computer), DOC (the
     ' stamped PDF with its texts, a hidden stamp holding the encrypted signature XML, signed by
     ' ValvaLor.pfx, AES-256 with accessibility and low-quality printing) and an empty SIGN.
     <Fact>
@@ -169,7 +169,7 @@ Public Class PdfWindowTests
         Assert.Matches("228 0 0 [\d.]+ 72 [\d.]+ cm", PageContent(doc.Pages(0)))
     End Sub
 
-    ' Job 4: "Abschließen" asks first: No keeps the window; Yes sends UDF only (IsExecuted=0,
+    ' "Abschließen" asks first: No keeps the window; Yes sends UDF only (IsExecuted=0,
     ' XG_Daten from [PrinterSender] databuffer) and closes it.
     <Fact>
     Public Sub AbschliessenSendsUdfOnly()

@@ -1,4 +1,4 @@
-' The jobs of ControlTextView and TXReplaceContainer (issue 4) on the word-processor stand-in,
+' The jobs of ControlTextView and TXReplaceContainer on the word-processor stand-in,
 ' through the program's own members: one test per job, then their rules.
 Imports SignatureServer
 Imports TextEditor
