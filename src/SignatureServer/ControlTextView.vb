@@ -793,12 +793,12 @@ Public Class ControlTextView
     With cb
       .Text = mFontInfo.Label
       .Enabled = True
-      CType(.ApplicationField, TXTextControl.TextField).Editable = False
+      .ApplicationField.Editable = False
     End With
 
     ' Lets the cursor stop both before and after the field, so text can be typed next to a
     ' checkbox.
-    CType(cb.ApplicationField, TXTextControl.TextField).DoubledInputPosition = True
+    cb.ApplicationField.DoubledInputPosition = True
     textControl1.ApplicationFields.Add(cb.ApplicationField)
 
   End Sub
