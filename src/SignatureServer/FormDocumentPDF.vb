@@ -369,7 +369,7 @@ Public Class FormDocumentPDF
 
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
         If m.Msg = WM_CHECK_DATA Then
-            onClosing = OpenSign()
+            signOpened = OpenSign()
         End If
         MyBase.WndProc(m)
 
@@ -648,7 +648,7 @@ Public Class FormDocumentPDF
 
     End Sub
 
-    Private onClosing As Boolean
+    Private signOpened As Boolean
 
     Private Sub CloseDocumentStart(sender As Object, e As EventArgs)
         Dim documentClosed As Boolean = False
