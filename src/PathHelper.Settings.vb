@@ -27,10 +27,11 @@ Partial Friend Class PathHelper
     End Sub
 
     ''' <summary>
-    ''' The on-screen keyboard of one dialog: ReadKeyboard() reads and keeps the program, ShowKeyboard()
-    ''' starts it (reading it first where ReadKeyboard() was not called) unless the one it started
-    ''' still runs, CloseKeyboard() ends that one. The program is [Settings] Keyboard of the settings file, osk.exe when the key
-    ''' is absent or empty; when it cannot be started the dialog goes on without it.
+    ''' The on-screen keyboard of one dialog: ReadKeyboard() reads and keeps the program,
+    ''' ShowKeyboard() starts it (reading it first where ReadKeyboard() was not called) unless the
+    ''' one it started still runs, CloseKeyboard() ends that one. The program is [Settings] Keyboard
+    ''' of the settings file, osk.exe when the key is absent or empty; when it cannot be started the
+    ''' dialog goes on without it.
     ''' </summary>
     Public Class FormState
 
